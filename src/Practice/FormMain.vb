@@ -835,11 +835,11 @@ Public Class FormMain
         ' When lap.db is missing, LapData.CheckDB runs before the connection opens. SetPassword is
         ' called before Open in both branches.
         If System.IO.File.Exists("lap.db") Then
-            con.SetPassword("<DB_PASSWORD>")
+            con.SetPassword("DB_PASSWORD")
             con.Open()
         Else
             LapData.CheckDB()
-            con.SetPassword("<DB_PASSWORD>")
+            con.SetPassword("DB_PASSWORD")
             con.Open()
         End If
     End Sub
@@ -850,11 +850,11 @@ Public Class FormMain
 
     Private Sub ConOpenNoise()
         If System.IO.File.Exists("noise.db") Then
-            conNoise.SetPassword("<DB_PASSWORD>")
+            conNoise.SetPassword("DB_PASSWORD")
             conNoise.Open()
         Else
             NoiseD.CheckDB()
-            conNoise.SetPassword("<DB_PASSWORD>")
+            conNoise.SetPassword("DB_PASSWORD")
             conNoise.Open()
         End If
     End Sub

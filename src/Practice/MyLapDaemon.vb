@@ -164,7 +164,7 @@ Public Class MyLapDaemon
 
         Using user = New DirectoryServices.DirectoryEntry(path)
             ' Turns the binary objectSid into its text form, such as S-1-5-21-111-222-333-1001.
-            defaultValue = New Security.Principal.SecurityIdentifier(CType(user.Properties("objectSid")(0), Byte()), 0).Value
+            defaultValue = New Global.System.Security.Principal.SecurityIdentifier(CType(user.Properties("objectSid")(0), Byte()), 0).Value
         End Using
 
         '機種依存でほぞを得ないので末尾は出さない
