@@ -215,6 +215,7 @@ Module SQLiteModule
         End Sub
         Private Sub CloseDB()
             If Not Connection.State = ConnectionState.Open Then Exit Sub
+            If DataReader IsNot Nothing Then DataReader.Close()
             Connection.Close()
 
         End Sub
@@ -1231,6 +1232,7 @@ Module SQLiteModule
         End Sub
 
         Private Sub CloseDB()
+            If DataReader IsNot Nothing Then DataReader.Close()
             Connection.Close()
         End Sub
 
@@ -1461,6 +1463,7 @@ Module SQLiteModule
 
                 If Not IsDBNull(DataReader("best_lap")) Then
                     bestLap = DataReader("best_lap")
+                    DataReader.Close()
                     Command = Connection.CreateCommand()
 
                     ' Finds the lap number of the best time. If several laps share that time, any
@@ -1498,6 +1501,7 @@ Module SQLiteModule
         End Sub
 
         Private Sub CloseDB()
+            If DataReader IsNot Nothing Then DataReader.Close()
             Connection.Close()
         End Sub
     End Class

@@ -40,7 +40,7 @@ Module Sound
             End If
         End Sub
         Public Sub PlayPassSound()
-            Dim filePas As String = "wave\pass.wav"
+            Dim filePas As String = "wave/pass.wav"
             ' File.Existsメソッドでpathファイルが存在するか調べる
             If System.IO.File.Exists(filePas) Then
                 PlayerPass.SoundLocation = filePas
@@ -52,7 +52,7 @@ Module Sound
         End Sub
         Public Sub PlayStartSound()
             Lang = My.Settings.timeReadLang.ToString
-            Dim filePas As String = "wave\" & Lang & "\start.wav"
+            Dim filePas As String = "wave/" & Lang & "/start.wav"
             ' File.Existsメソッドでpathファイルが存在するか調べる
             If System.IO.File.Exists(filePas) Then
                 PlayerPass.SoundLocation = filePas
@@ -70,10 +70,10 @@ Module Sound
                 ' Last digit of the whole seconds, e.g. "23.456" gives "3" and the file
                 ' jihou_3byou_01.wav.
                 Dim digit As String = pLapTime.Split(".")(0).Substring(Len(pLapTime.Split(".")(0)) - 1, 1)
-                Dim file1 As String = "wave\" & Lang & "\jihou_" & CInt(digit).ToString("0") & "byou_01.wav"
+                Dim file1 As String = "wave/" & Lang & "/jihou_" & CInt(digit).ToString("0") & "byou_01.wav"
                 ' First decimal digit padded to three places, e.g. "4" gives num004_01.wav.
                 Dim digit2 As String = pLapTime.Split(".")(1).Substring(0, 1)
-                Dim file2 As String = "wave\" & Lang & "\num" & CInt(digit2).ToString("000") & "_01.wav"
+                Dim file2 As String = "wave/" & Lang & "/num" & CInt(digit2).ToString("000") & "_01.wav"
                 If System.IO.File.Exists(file1) And System.IO.File.Exists(file2) Then
 
                     Dim fsIn As New FileStream(file1, FileMode.Open, FileAccess.Read)

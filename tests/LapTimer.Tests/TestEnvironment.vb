@@ -1,0 +1,98 @@
+Imports System.Data.SQLite
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>One working folder for the run (lap.db, noise.db), the settings the tests rely on, and helpers.</summary>
+Public Module TestEnvironment
+    Private ReadOnly Folder As String = InitFolder()
+
+    Private Function InitFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "laptimer-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Directory.SetCurrentDirectory(dir)
+        With My.MySettings.Default
+            .lapMin = 5000
+            .lapMax = "60000"
+            .enableLapD = False
+            .lapMail = False
+            .timeRead = False
+            .adEnable = False
+            .rc2Mode = False
+            .secretMode = False
+            .comPortID = 0
+            .updateIntaval = 1
+        End With
+        Return dir
+    End Function
+
+    Public Sub Init()
+        Directory.SetCurrentDirectory(Folder)
+    End Sub
+
+    Public Function Query(ByVal sql As String, ByVal Optional file As String = "lap.db") As DataTable
+        Using con As New SQLiteConnection("Data Source=" & file)
+            con.SetPassword("DB_PASSWORD")
+            con.Open()
+            Dim table As New DataTable
+            Using adapter As New SQLiteDataAdapter(sql, con)
+                adapter.Fill(table)
+            End Using
+            Return table
+        End Using
+    End Function
+
+    Public Function Scalar(ByVal sql As String) As Object
+        Return Query(sql).Rows(0)(0)
+    End Function
+
+    ''' <summary>Runs the body on its own STA thread, as the program's UI thread; rethrows its failure.</summary>
+    Public Sub OnUiThread(ByVal body As Action)
+        Dim failure As Exception = Nothing
+        Dim t As New Thread(Sub()
+                                Try
+                                    body()
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ''' <summary>Pumps window messages until the condition holds or the time runs out.</summary>
+    Public Function PumpUntil(ByVal condition As Func(Of Boolean), ByVal seconds As Integer) As Boolean
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(seconds)
+        While DateTime.Now < deadline
+            Application.DoEvents()
+            If condition() Then Return True
+            Thread.Sleep(50)
+        End While
+        Return condition()
+    End Function
+
+    Public Function FreePort() As Integer
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Return port
+    End Function
+
+    ''' <summary>Starts the decoder stand-in on a free port with the given input and points COM1 at it.</summary>
+    Public Function StartDecoder(ByVal input As String, ByVal id As String, ByVal speed As Integer) As Process
+        Dim port As Integer = FreePort()
+        Dim inputFile As String = Path.Combine(Folder, "decoder-" & port & ".txt")
+        File.WriteAllText(inputFile, input)
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(TestEnvironment).Assembly.Location), "Decoder.exe")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & inputFile & """ --port " & port & " --id " & id & " --speed " & speed)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Dim decoder As Process = Process.Start(info)
+        decoder.StandardOutput.ReadLine()
+        Environment.SetEnvironmentVariable("PRACTICE_DECODER_PORT", port.ToString)
+        Return decoder
+    End Function
+End Module
