@@ -80,13 +80,22 @@ Namespace System.Windows.Forms.DataVisualization.Charting
     Public Class DataPointCollection
         Inherits List(Of DataPoint)
 
+        Friend Chart As Chart
+
         Public Overloads Sub Add(ByVal y As Object)
             MyBase.Add(New DataPoint With {.XValue = Count + 1, .YValue = Convert.ToDouble(y)})
+            If Chart IsNot Nothing Then Chart.Invalidate()
         End Sub
 
         Public Sub AddXY(ByVal x As Object, ByVal y As Object)
             Dim xValue As Double = If(TypeOf x Is Date, CDate(x).ToOADate(), Convert.ToDouble(x))
             MyBase.Add(New DataPoint With {.XValue = xValue, .YValue = Convert.ToDouble(y)})
+            If Chart IsNot Nothing Then Chart.Invalidate()
+        End Sub
+
+        Public Overloads Sub Clear()
+            MyBase.Clear()
+            If Chart IsNot Nothing Then Chart.Invalidate()
         End Sub
     End Class
 
@@ -110,11 +119,24 @@ Namespace System.Windows.Forms.DataVisualization.Charting
     Public Class SeriesCollection
         Inherits List(Of Series)
 
+        Friend Chart As Chart
+
+        Public Overloads Sub Add(ByVal s As Series)
+            s.Points.Chart = Chart
+            MyBase.Add(s)
+            Chart.Invalidate()
+        End Sub
+
         Public Overloads Function Add(ByVal name As String) As Series
             Dim s As New Series(name)
-            MyBase.Add(s)
+            Add(s)
             Return s
         End Function
+
+        Public Overloads Sub Clear()
+            MyBase.Clear()
+            Chart.Invalidate()
+        End Sub
 
         Default Public Overloads ReadOnly Property Item(ByVal name As String) As Series
             Get
@@ -134,6 +156,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Private Shared ReadOnly Colors As Color() = {Color.Blue, Color.Red, Color.Green, Color.DarkOrange, Color.Purple, Color.Teal}
 
         Public Sub New()
+            Series.Chart = Me
             DoubleBuffered = True
             BackColor = Color.White
         End Sub
@@ -165,10 +188,12 @@ Namespace System.Windows.Forms.DataVisualization.Charting
                                                       If Not axisY.IsReversed Then fy = 1 - fy
                                                       Return New PointF(CSng(area.Left + (p.XValue - minX) / (maxX - minX) * area.Width), CSng(area.Top + fy * area.Height))
                                                   End Function).ToArray()
+                e.Graphics.SetClip(area)
                 Using pen As New Pen(color, 2)
                     If pts.Length > 1 Then e.Graphics.DrawLines(pen, pts)
                     If pts.Length = 1 Then e.Graphics.DrawEllipse(pen, pts(0).X - 2, pts(0).Y - 2, 4, 4)
                 End Using
+                e.Graphics.ResetClip()
                 Using brush As New SolidBrush(color)
                     e.Graphics.DrawString(If(Series(i).LegendText, Series(i).Name), Font, brush, area.Left + 4, area.Bottom + 2 - Font.Height * (Series.Count - i))
                 End Using

@@ -1,0 +1,70 @@
+Imports Practice
+
+''' <summary>The lap timer's jobs through its windows, as the program joins them.</summary>
+Public Class FormMainJobTests
+    Public Sub New()
+        TestEnvironment.Init()
+    End Sub
+
+    <Fact>
+    Public Sub DecoderHandshakePassingsNoiseAndTimeOut()
+        Dim input As String = String.Join(vbLf, {
+            "P 3001 36000.000 40 3", "P 3002 36001.000 35 2", "N 30",
+            "P 3001 36020.000 41 4", "P 3002 36022.000 36 3", "P 3001 36023.000 39 5", "N 34",
+            "P 3001 36041.000 42 6", "P 3002 36043.000 30 4", "P 3001 36062.000 40 7",
+            "P 3002 36064.000 33 5", "P 3002 36085.000 31 6"})
+        Dim decoder As Process = StartDecoder(input, "4321", 20)
+        Try
+            OnUiThread(
+                Sub()
+                    My.MySettings.Default.rc2Mode = True
+                    Dim form As FormMain = My.MyProject.Forms.FormMain
+                    form.TimerTimeOut.Interval = 500
+                    form.TimerNoise.Interval = 1000
+                    form.Show()
+                    Assert.Equal("4321", My.MySettings.Default.decoderID)
+                    Assert.Contains("DecoderID=4321", form.TextBoxLog.Text)
+                    Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_d where tp_no in (3001, 3002)")) = 10, 30))
+                    Assert.True(PumpUntil(Function() form.DataGridView1.Rows.Cast(Of DataGridViewRow).Count(Function(r) {"3001", "3002"}.Contains(r.Cells("TPNum").Value.ToString)) = 2, 10))
+                    Assert.Equal(1L, Scalar("select error_flg from session_d where tp_no = 3001 and lap_time = 3000"))
+                    Assert.Equal({3L, 18000L}, {Scalar("select laps from session_h where tp_no = 3001"), Scalar("select best_lap from session_h where tp_no = 3001")})
+                    Assert.StartsWith("Last:34 Max:34", form.TextBoxNoise.Text)
+                    Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_h where tp_no in (3001, 3002) and run_flg = 0")) = 2, 20))
+                    Assert.True(PumpUntil(Function() Query("select * from noise_data where max = 34", "noise.db").Rows.Count > 0, 10))
+                End Sub)
+        Finally
+            decoder.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RegisterNameSavesTheDriver()
+        Call New SQLiteModule.CLapData().CheckDB()
+        OnUiThread(
+            Sub()
+                Dim form As FormTP = My.MyProject.Forms.FormTP
+                form.SetTPNum("3100")
+                form.Show()
+                form.TextBoxClass.Text = "Open"
+                form.TextBoxDriver.Text = "Carol"
+                form.ButtonOK.PerformClick()
+            End Sub)
+        Dim info As New SQLiteModule.TPInfo
+        info.getTPinfo("3100")
+        Assert.Equal({"Carol", "Open"}, {info.DriverName, info.ClassName})
+    End Sub
+
+    <Fact>
+    Public Sub ConfigSavesAChangedSetting()
+        OnUiThread(
+            Sub()
+                Dim form As FormConfig = My.MyProject.Forms.FormConfig
+                form.Show()
+                form.TextBoxTrackName.Text = "North Loop"
+                form.ButtonOK.PerformClick()
+            End Sub)
+        My.MySettings.Default.Reload()
+        Assert.Equal("North Loop", My.MySettings.Default.trackName)
+        Assert.Equal("60000", My.MySettings.Default.lapMax)
+    End Sub
+End Class
