@@ -95,4 +95,20 @@ Public Module TestEnvironment
         Environment.SetEnvironmentVariable("PRACTICE_DECODER_PORT", port.ToString)
         Return decoder
     End Function
+
+    ''' <summary>Starts the web server stand-in on a free port with its files in a new folder; the
+    ''' program's web requests go to it as to a proxy, as http_proxy does for the program.</summary>
+    Public Function StartWebServer(ByRef folderOut As String) As Process
+        Dim port As Integer = FreePort()
+        folderOut = Path.Combine(Folder, "web-" & port)
+        Directory.CreateDirectory(folderOut)
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(TestEnvironment).Assembly.Location), "WebServer.exe")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --dir """ & folderOut & """")
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Dim server As Process = Process.Start(info)
+        server.StandardOutput.ReadLine()
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & port)
+        Return server
+    End Function
 End Module

@@ -1,0 +1,105 @@
+Imports Practice
+Imports Practice.SQLiteModule
+
+''' <summary>The lap timer's web jobs against the web server stand-in: lap mail, status, messages, registration.</summary>
+Public Class WebServerTests
+    Implements IDisposable
+
+    Private ReadOnly mServer As Process
+    Private ReadOnly mFolder As String
+
+    Public Sub New()
+        TestEnvironment.Init()
+        mServer = StartWebServer(mFolder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mServer.HasExited Then mServer.Kill()
+        Net.WebRequest.DefaultWebProxy = Nothing
+    End Sub
+
+    <Fact>
+    Public Sub LapMailSendsTheSessionReportWithBestLapAndForecast()
+        Dim lapData As New CLapData
+        lapData.CheckDB()
+        Dim driver As New TPInfo
+        driver.getTPinfo("4001")
+        driver.DriverName = "Dave"
+        driver.ClassName = "Pro"
+        driver.MailAddress = "dave@example.org"
+        driver.saveTPInfo()
+        For Each t As Integer In {60000000, 60020000, 60038000, 60060000}
+            lapData.SetPassData("2026-12-15 16:40:00", 4001, t, 10, 20)
+        Next
+        Dim id As Integer = CInt(Scalar("select max(session_id) from session_h where tp_no = 4001"))
+        My.MySettings.Default.lapMail = True
+        My.MySettings.Default.expectedTime3 = True
+        Try
+            Assert.True(lapData.LapMailNow(id))
+        Finally
+            My.MySettings.Default.lapMail = False
+            My.MySettings.Default.expectedTime3 = False
+        End Try
+        Dim mail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(mFolder, "mail")).Single())
+        Assert.Contains("To: dave@example.org", mail)
+        Assert.Contains("Driver: Dave", mail)
+        Assert.Contains("Best Lap: 18.000 (2)", mail)
+        Assert.Contains("Ave Lap: 20.000", mail)
+        Assert.Contains("3min: 10L 3:20.0", mail)
+        Assert.Contains("LAP 002  00:38.000  18.000  -- BL --", mail)
+        Assert.Contains("LAP 003  01:00.000  22.000", mail)
+    End Sub
+
+    <Fact>
+    Public Sub ADriverWithoutAMailAddressGetsNoMail()
+        Dim lapData As New CLapData
+        lapData.SetPassData("2026-12-15 16:50:00", 4002, 61000000, 10, 20)
+        lapData.SetPassData("2026-12-15 16:50:20", 4002, 61020000, 10, 20)
+        My.MySettings.Default.lapMail = True
+        Try
+            Assert.False(lapData.LapMailNow(CInt(Scalar("select max(session_id) from session_h where tp_no = 4002"))))
+        Finally
+            My.MySettings.Default.lapMail = False
+        End Try
+        Assert.Empty(Directory.GetFiles(Path.Combine(mFolder, "mail")))
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationIsRefusedAndTheTrialStays()
+        Call New CLapData().CheckDB()
+        Dim main As FormMain = My.MyProject.Forms.FormMain
+        Dim licence As Func(Of String) = Function() String.Join(",", Query("select key, value from m_param where key in ('ExpireDate', 'LicensePlan', 'UserName') order by key").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r(1)))
+        Dim before As String = licence()
+        Assert.Equal(1, main.LicenseRegist("ABCD-1234"))
+        Assert.Equal(before, licence())
+        Assert.Contains("pass_code=ABCD-1234", File.ReadAllText(Path.Combine(mFolder, "posts", "practice1.log")))
+    End Sub
+
+    <Fact>
+    Public Sub StatusPostsCarryTheCountsAndMessagesComeFromTheServer()
+        Dim license As New MyLicense
+        Assert.True(license.PostPGStatus("PG", "TEST", 3, 4, 5))
+        Dim log As String = Path.Combine(mFolder, "posts", "pg_status.log")
+        Assert.True(PumpUntil(Function() File.Exists(log), 10))
+        Assert.Contains("memo=TEST" & vbTab, File.ReadAllText(log))
+        Assert.Contains("cnt_driver=3" & vbTab & "cnt_run=4" & vbTab & "cnt_lap=5", File.ReadAllText(log))
+        File.WriteAllText(Path.Combine(mFolder, "message-startup.txt"), "Track opens at nine")
+        Assert.Equal("Track opens at nine", license.GetStartupMessage())
+        Assert.Equal("", license.GetADMessage())
+    End Sub
+
+    <Fact>
+    Public Sub WithNoServerNothingIsSentAndTheMessageSaysSo()
+        mServer.Kill()
+        mServer.WaitForExit()
+        Dim license As New MyLicense
+        Assert.Equal(My.Resources.AboutLicenseResM1, license.GetStartupMessage())
+        Assert.Equal(-1, license.LicecseRegist("ABCD", ""))
+        My.MySettings.Default.lapMail = True
+        Try
+            Assert.False(New CLapData().LapMailNow(0))
+        Finally
+            My.MySettings.Default.lapMail = False
+        End Try
+    End Sub
+End Class
