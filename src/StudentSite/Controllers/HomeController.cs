@@ -79,7 +79,7 @@ namespace practice.Controllers
             var email = Request["email"];
             std.Email = email;
             db.SaveChanges();
-            return RedirectToAction("StudentsList");
+            return RedirectToAction("studentsList");
         }
 
         public ActionResult adminLogin1()
@@ -103,7 +103,7 @@ namespace practice.Controllers
             var del = db.StdRecords.Find(id);
             db.StdRecords.Remove(del);
             db.SaveChanges();
-            return RedirectToAction("StudentsList");
+            return RedirectToAction("studentsList");
 
 
         }
@@ -133,7 +133,7 @@ namespace practice.Controllers
             for(int i=0; i<Request.Files.Count; i++)
             {
                 var file = Request.Files[i];
-                file.SaveAs(Server.MapPath("~\\images\\"+Path.GetFileName(file.FileName)));
+                file.SaveAs(Server.MapPath("~/images/"+Path.GetFileName(file.FileName)));
 
             }
             return View("upload");

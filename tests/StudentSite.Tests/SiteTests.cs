@@ -1,0 +1,118 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Http;
+using System.Net.Sockets;
+using System.Text.RegularExpressions;
+using System.Threading;
+using Xunit;
+
+/// <summary>Starts the site as the README does (run-site.sh: fastcgi-mono-server4 behind nginx) on a free port.</summary>
+public sealed class Site : IDisposable
+{
+    public static readonly string Folder = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(typeof(Site).Assembly.Location), "../../../../../src/StudentSite"));
+    public readonly int Port;
+    public readonly HttpClient Client;
+
+    public Site()
+    {
+        var listener = new TcpListener(IPAddress.Loopback, 0);
+        listener.Start();
+        Port = ((IPEndPoint)listener.LocalEndpoint).Port;
+        listener.Stop();
+        Shell(Path.Combine(Folder, "run-site.sh"), Port.ToString());
+        Client = new HttpClient(new HttpClientHandler { AllowAutoRedirect = false }) { BaseAddress = new Uri("http://127.0.0.1:" + Port) };
+        for (int i = 0; i < 120; i++)
+        {
+            try { if (Client.GetAsync("/Home/Index").Result.StatusCode == HttpStatusCode.OK) return; } catch (AggregateException) { }
+            Thread.Sleep(500);
+        }
+        throw new Exception("the site did not start");
+    }
+
+    public static string Shell(string file, string args)
+    {
+        var info = new ProcessStartInfo("bash", "\"" + file + "\" " + args) { UseShellExecute = false, RedirectStandardOutput = true };
+        using (var p = Process.Start(info)) { string output = p.StandardOutput.ReadToEnd(); p.WaitForExit(); return output; }
+    }
+
+    public void Dispose() => Shell(Path.Combine(Folder, "run-site.sh"), "stop " + Port);
+}
+
+public class SiteTests : IClassFixture<Site>
+{
+    private readonly HttpClient client;
+
+    public SiteTests(Site site) { client = site.Client; }
+
+    private HttpResponseMessage Post(string path, params string[] fields)
+    {
+        var pairs = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<string, string>>();
+        for (int i = 0; i < fields.Length; i += 2) pairs.Add(new System.Collections.Generic.KeyValuePair<string, string>(fields[i], fields[i + 1]));
+        return client.PostAsync(path, new FormUrlEncodedContent(pairs)).Result;
+    }
+
+    private string Target(HttpResponseMessage redirect) => new Uri(client.BaseAddress, redirect.Headers.Location).AbsolutePath;
+
+    private string Get(string path) => client.GetStringAsync(path).Result;
+
+    private int IdOf(string name) => int.Parse(Regex.Match(Get("/Home/studentsList"), "<td>" + name + "</td>.*?/Home/update/(\\d+)", RegexOptions.Singleline).Groups[1].Value);
+
+    [Fact]
+    public void RegisteredStudentsAreListed()
+    {
+        var added = Post("/Home/AddStudent", "Name", "Ravi", "FName", "Kumar", "Phone", "555-0101", "Email", "ravi@example.org");
+        Assert.Equal("/Home/thanks", Target(added));
+        Assert.Contains("<td>Ravi</td><td>Kumar</td><td>555-0101</td><td>ravi@example.org</td>", Get("/Home/studentsList"));
+    }
+
+    [Fact]
+    public void UpdateChangesTheRecordAndShowsTheList()
+    {
+        Post("/Home/AddStudent", "Name", "Sara", "FName", "Ali", "Phone", "555-0202", "Email", "sara@example.org");
+        int id = IdOf("Sara");
+        Assert.Contains("value=\"555-0202\"", Get("/Home/update/" + id));
+        var updated = Post("/Home/updateConfirm/" + id, "name", "Sara A", "father", "Ali", "phone", "555-0999", "email", "sara@example.org");
+        Assert.Equal("/Home/studentsList", Target(updated));
+        Assert.Contains("<td>Sara A</td><td>Ali</td><td>555-0999</td>", Get(Target(updated)));
+    }
+
+    [Fact]
+    public void DeleteRemovesTheRecordAndShowsTheList()
+    {
+        Post("/Home/AddStudent", "Name", "Omar", "FName", "Said", "Phone", "555-0303", "Email", "omar@example.org");
+        var deleted = client.GetAsync("/Home/deleteStudent/" + IdOf("Omar")).Result;
+        Assert.Equal("/Home/studentsList", Target(deleted));
+        Assert.DoesNotContain("<td>Omar</td>", Get(Target(deleted)));
+    }
+
+    [Fact]
+    public void AdminLoginTakesTheRightPasswordOnly()
+    {
+        Site.Shell("-c", "'sqlite3 \"" + Site.Folder + "/App_Data/Database1.sqlite\" \"insert into AdmLogin(UserNameA, PasswordA) values (\\\"tester\\\", \\\"s3cret\\\")\"'");
+        Assert.Equal("/Home/admHome", Target(Post("/Home/adminLogin1", "userName", "tester", "password", "s3cret")));
+        Assert.Equal("/Home/adminLogin", Target(Post("/Home/adminLogin1", "userName", "tester", "password", "wrong")));
+    }
+
+    [Fact]
+    public void UploadedFilesLandInImages()
+    {
+        string name = "upload-" + Guid.NewGuid().ToString("N") + ".txt";
+        var form = new MultipartFormDataContent { { new StringContent("uploaded text"), "files", name } };
+        Assert.Equal(HttpStatusCode.OK, client.PostAsync("/Home/Save", form).Result.StatusCode);
+        string stored = Path.Combine(Site.Folder, "images", name);
+        Assert.Equal("uploaded text", File.ReadAllText(stored));
+        File.Delete(stored);
+    }
+
+    [Fact]
+    public void WebApiRouteAnswersUnderApiAndBinIsRefused()
+    {
+        var api = client.GetAsync("/api/students").Result;
+        Assert.Equal(HttpStatusCode.NotFound, api.StatusCode);
+        Assert.Contains("No HTTP resource was found", api.Content.ReadAsStringAsync().Result);
+        Assert.Equal(HttpStatusCode.Forbidden, client.GetAsync("/bin/practice.dll").Result.StatusCode);
+        Assert.Equal(HttpStatusCode.Forbidden, client.GetAsync("/App_Data/Database1.sqlite").Result.StatusCode);
+    }
+}
