@@ -2115,7 +2115,7 @@ namespace Practice
 
 		private void AboutPractice_ItemClick_1(object sender, DevExpress.XtraBars.ItemClickEventArgs e)
 		{
-			System.Diagnostics.Process.Start("Images\\Practice.htm");
+			System.Diagnostics.Process.Start("Images/Practice.htm");
 		}
 	}
 }

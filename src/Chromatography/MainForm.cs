@@ -421,7 +421,7 @@ namespace Practice
 			this.Text = textBase;
 			// Needs Images\Practice.jpg under the directory read in the constructor;
 			// Image.FromFile throws if the file is absent.
-			System.Drawing.Image returnImage = System.Drawing.Image.FromFile(systemDirectory + "\\Images\\Practice.jpg");
+			System.Drawing.Image returnImage = System.Drawing.Image.FromFile(systemDirectory + "/Images/Practice.jpg");
 			// The picture is scaled once to the client size at this point, e.g. a 1920x1000 client
 			// gives a 1920x1000 bitmap whatever the file's own size.
 			System.Drawing.Bitmap returnImage2 = new System.Drawing.Bitmap(returnImage, this.ClientSize.Width, this.ClientSize.Height);
@@ -507,7 +507,7 @@ namespace Practice
 		private void barButtonItem_AboutPractice_ItemClick(object sender, DevExpress.XtraBars.ItemClickEventArgs e)
 		{
 			// The page opens with the shell's default handler for .htm files.
-			System.Diagnostics.Process.Start("Images\\Practice.htm");// relative to this.systemDirectory;
+			System.Diagnostics.Process.Start("Images/Practice.htm");// relative to this.systemDirectory;
 		}
 	}
 }

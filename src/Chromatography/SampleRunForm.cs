@@ -1,0 +1,166 @@
+using System;
+using System.Collections;
+using System.Drawing;
+using System.Threading;
+using System.Windows.Forms;
+
+namespace Practice
+{
+    /// <summary>The window of one sample run: its chromatogram above, each detector's peaks below.</summary>
+    public class SampleRunForm : Form
+    {
+        public SampleRun sampleRun;
+        public SequenceForm sequenceForm;
+        public PeakList_UserControl peakList_UC;
+        public DetectorCurve_UserControl detectorCurve_UC;
+        private readonly ToolStripStatusLabel statusLabel = new ToolStripStatusLabel("Ready");
+
+        public delegate void Update_Contents_Delegate();
+        public Update_Contents_Delegate update_Contents_Delegate;
+        public delegate void Status_barStaticItemCaptionChange_Delegate(string caption);
+        public Status_barStaticItemCaptionChange_Delegate status_barStaticItemCaptionChange_Delegate;
+
+        public SampleRunForm(SampleRun sampleRun)
+        {
+            this.sampleRun = sampleRun;
+            sequenceForm = sampleRun.Get_ParentObject("SequenceForm") as SequenceForm;
+            sampleRun.sampleRunForm = this;
+            sampleRun.CheckToLoadedFormFile();
+            update_Contents_Delegate = UpdateContents;
+            status_barStaticItemCaptionChange_Delegate = caption => statusLabel.Text = caption;
+
+            ClientSize = new Size(800, 560);
+            detectorCurve_UC = new DetectorCurve_UserControl(sampleRun) { Dock = DockStyle.Fill };
+            peakList_UC = new PeakList_UserControl { Dock = DockStyle.Bottom, Height = 170 };
+            var status = new StatusStrip();
+            status.Items.Add(statusLabel);
+            Controls.Add(detectorCurve_UC);
+            Controls.Add(peakList_UC);
+            Controls.Add(status);
+            UpdateContents();
+            Load += (s, e) => sampleRun.loaded_sampleRunForm.Set();
+            Disposed += (s, e) =>
+            {
+                sampleRun.sampleRunForm = null;
+                sampleRun.loaded_sampleRunForm.Reset();
+                sampleRun.CheckToReleaseFromFile();
+            };
+        }
+
+        /// <summary>Shows the run's detectors again: one peak list each, and the curve.</summary>
+        public void UpdateContents()
+        {
+            peakList_UC.SetDetectors(sampleRun.detectorDataList);
+            detectorCurve_UC.detectorCurve_DPB.update_DPB_Delegate(-1, -1);
+        }
+    }
+
+    /// <summary>Holds the run's chromatogram panel.</summary>
+    public class DetectorCurve_UserControl : UserControl
+    {
+        public DetectorCurve_DPB detectorCurve_DPB;
+
+        public DetectorCurve_UserControl(SampleRun sampleRun)
+        {
+            detectorCurve_DPB = new DetectorCurve_DPB(sampleRun) { Dock = DockStyle.Fill };
+            Controls.Add(detectorCurve_DPB);
+        }
+    }
+
+    /// <summary>Paints the first detector's curve and peaks.</summary>
+    public class DetectorCurve_DPB : Panel
+    {
+        private readonly SampleRun sampleRun;
+        public ManualResetEvent haveToReArrangeLayOut = new ManualResetEvent(true);
+        public delegate void Update_DPB_Delegate(int startIdx, int endIdx);
+        public Update_DPB_Delegate update_DPB_Delegate;
+
+        public DetectorCurve_DPB(SampleRun sampleRun)
+        {
+            this.sampleRun = sampleRun;
+            DoubleBuffered = true;
+            BackColor = Color.White;
+            // A range of new readings (-1, -1: all of them) widens the shown ranges and repaints.
+            update_DPB_Delegate = (start, end) =>
+            {
+                DetectorData data = First();
+                if (data != null) data.InitialDisplayedRanges(null);
+                haveToReArrangeLayOut.Set();
+                Invalidate();
+            };
+        }
+
+        private DetectorData First() { return sampleRun.detectorDataList.Count > 0 ? sampleRun.detectorDataList[0] : null; }
+
+        protected override void OnResize(EventArgs e) { base.OnResize(e); haveToReArrangeLayOut.Set(); Invalidate(); }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            DetectorData data = First();
+            if (data == null) return;
+            if (haveToReArrangeLayOut.WaitOne(0, false))
+            {
+                GraphicRelateds.ReArrangeLayOut_DisplayedCurveList(data.displayedCurveList, null, null, ClientRectangle, data);
+                haveToReArrangeLayOut.Reset();
+            }
+            GraphicRelateds.PaintObjects_DisplayedCurveList(data.displayedCurveList, null, e.Graphics, ClientRectangle, data, Screen.PrimaryScreen.Bounds, false);
+        }
+    }
+
+    /// <summary>One DetectorPeak_UserControl for each detector of the run.</summary>
+    public class PeakList_UserControl : UserControl
+    {
+        public ArrayList detectorPeak_UserControlList = new ArrayList();
+
+        public void SetDetectors(DetectorDataList detectors)
+        {
+            Controls.Clear();
+            detectorPeak_UserControlList.Clear();
+            for (int i = 0; i < detectors.Count; i++)
+            {
+                var list = new DetectorPeak_UserControl(detectors[i]) { Dock = DockStyle.Fill };
+                detectorPeak_UserControlList.Add(list);
+                Controls.Add(list);
+                list.Update_peakList(DetectorPeak_UserControl.enum_Update_peakList_Purposes.Retrieve_PeakList, false, -1);
+            }
+        }
+    }
+
+    /// <summary>The peaks of one detector: retention time, height, area, start and end.</summary>
+    public class DetectorPeak_UserControl : UserControl
+    {
+        public enum enum_Update_peakList_Purposes { Retrieve_PeakList }
+        public delegate void Update_peakList_Delegate(enum_Update_peakList_Purposes purpose, bool flag, int index);
+        public Update_peakList_Delegate update_peakList_Delegate;
+        public DetectorData detectorData;
+        public ListView listView = new ListView { Dock = DockStyle.Fill, View = View.Details, FullRowSelect = true };
+
+        public DetectorPeak_UserControl(DetectorData detectorData)
+        {
+            this.detectorData = detectorData;
+            foreach (string column in new[] { "Peak", "Retention time (min)", "Height (V)", "Area (V·min)", "Start (min)", "End (min)" })
+                listView.Columns.Add(column, 120);
+            Controls.Add(listView);
+            update_peakList_Delegate = Update_peakList;
+        }
+
+        /// <summary>Shows the detector's current peak list.</summary>
+        public void Update_peakList(enum_Update_peakList_Purposes purpose, bool flag, int index)
+        {
+            listView.Items.Clear();
+            DetectorPoint[] points = detectorData.detectorPointList.ToArray();
+            DetectorPeak[] peaks = detectorData.peakList.ToArray();
+            for (int i = 0; i < peaks.Length; i++)
+            {
+                DetectorPeak p = peaks[i];
+                listView.Items.Add(new ListViewItem(new[]
+                {
+                    (i + 1).ToString(), p.retentionTime.ToString("0.000"), p.height.ToString("0.0000"), p.area.ToString("0.0000"),
+                    p.startIdx < points.Length ? points[p.startIdx].time.ToString("0.000") : "",
+                    p.endIdx < points.Length ? points[p.endIdx].time.ToString("0.000") : ""
+                }));
+            }
+        }
+    }
+}
