@@ -59,8 +59,10 @@ namespace DevExpress.XtraGrid
 
         public void RefreshDataSource()
         {
+            int focused = mainView != null ? mainView.FocusedRowHandle : -1;
             if (mainView != null) mainView.BuildColumns();
             Table.RowCount = Rows == null ? 0 : Rows.Count;
+            if (mainView != null) mainView.FocusedRowHandle = focused;
             Table.Invalidate();
         }
 
@@ -191,15 +193,26 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
             }
         }
 
-        /// <summary>The row of the current cell, -1 without one; setting it moves the current cell.</summary>
+        private int focusedRow = -1;
+
+        /// <summary>
+        /// The row of the current cell; it is kept while the grid is rebound (a list index), and
+        /// setting it moves the current cell.
+        /// </summary>
         public int FocusedRowHandle
         {
-            get { return grid?.Table.CurrentCell?.RowIndex ?? -1; }
+            get
+            {
+                DataGridViewCell cell = grid?.Table.CurrentCell;
+                if (cell != null) focusedRow = cell.RowIndex;
+                return focusedRow;
+            }
             set
             {
+                focusedRow = value;
                 DataGridView t = grid.Table;
-                if (value >= 0 && value < t.RowCount && t.ColumnCount > 0)
-                    t.CurrentCell = t.Rows[value].Cells[Math.Max(0, t.CurrentCell?.ColumnIndex ?? 0)];
+                if (value >= 0 && t.ColumnCount > 0 && t.RowCount > 0)
+                    t.CurrentCell = t.Rows[Math.Min(value, t.RowCount - 1)].Cells[Math.Max(0, t.CurrentCell?.ColumnIndex ?? 0)];
             }
         }
 

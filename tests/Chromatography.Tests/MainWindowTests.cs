@@ -1,0 +1,47 @@
+using System;
+using System.IO;
+using System.Linq;
+using Practice;
+using Xunit;
+
+/// <summary>The main window: start, language, and the way to the sequence window.</summary>
+public class MainWindowTests
+{
+    public MainWindowTests() { Environment.SetEnvironmentVariable("MP9401_SIGNAL", null); }
+
+    [Fact]
+    public void StartsWithItsPictureAndNoCardFound()
+    {
+        Ui.Run(ui =>
+        {
+            var main = new MainForm();
+            main.Show();
+            Assert.StartsWith("OBVENOR", main.Text);
+            Assert.NotNull(main.BackgroundImage);
+            Assert.Equal(0, main.deviceList.Count);
+            Assert.False(main.deviceList.IsAllDeviceValid());
+        });
+    }
+
+    [Fact]
+    public void LanguageSwitchesCaptionsAndRefusesAValueNotInTheList()
+    {
+        Ui.Run(ui =>
+        {
+            var main = new MainForm();
+            main.Show();
+            var language = Ui.Field<DevExpress.XtraBars.BarEditItem>(main, "barEditItem_Language");
+            var file = Ui.Field<DevExpress.XtraBars.BarSubItem>(main, "barSubItem_File");
+            language.EditValue = MainForm.enum_Language.English;
+            Assert.Equal("File", file.Caption);
+            Assert.EndsWith("Chromatography Data System: Practice 1.3", main.Text);
+            language.EditValue = MainForm.enum_Language.Chinese_Traditional;
+            Assert.Equal("檔案", file.Caption);
+            language.EditValue = "Klingon";
+            Ui.PumpUntil(() => ui.Messages.Count > 0, 5);
+            Assert.Equal("無效數值", ui.Messages.Single());
+            Assert.Equal(MainForm.enum_Language.Chinese_Traditional, main.language);
+            Assert.Equal(MainForm.enum_Language.Chinese_Traditional, language.EditValue);
+        });
+    }
+}
