@@ -250,7 +250,7 @@ namespace Practice
             Rectangle area = curves.plotArea;
             g.FillRectangle(Brushes.White, rectangle);
             g.DrawRectangle(Pens.Gray, area);
-            bool large = area.Width > 150;
+            bool large = area.Width > 150 && area.Height > 80;
             if (large)
             {
                 using (Font font = new Font(FontFamily.GenericSansSerif, 8))

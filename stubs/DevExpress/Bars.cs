@@ -43,6 +43,7 @@ namespace DevExpress.XtraBars
             {
                 DockControls[i].Dock = i == 0 ? DockStyle.Top : i == 1 ? DockStyle.Bottom : i == 2 ? DockStyle.Left : DockStyle.Right;
                 DockControls[i].Size = new Size(0, 0);
+                DockControls[i].BringToFront();
             }
             if (MainMenu != null && DockControls.Count > 0)
             {
