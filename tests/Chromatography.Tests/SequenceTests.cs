@@ -102,6 +102,31 @@ public class SequenceTests
     }
 
     [Fact]
+    public void ConfigurationsApplyToEveryRunAndCancelDropsANewSequence()
+    {
+        Ui.Run(ui =>
+        {
+            var main = new MainForm();
+            main.Show();
+            SequenceForm form = NewSequence(ui, main, 2, 1, 5);
+            ui.ConfiguredChannel = 1;
+            Ui.Click(form, "SequenceConfigurations_barButtonItem");
+            SequenceForm opened = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open);
+            Assert.Equal(1, opened.curSequence.usedDetectorList[0].channelIndexIn_Device);
+            foreach (SampleRun run in new[] { opened.curSampleRunList[0], opened.curSampleRunList[1] })
+            {
+                run.CheckToLoadedFormFile();
+                Assert.Equal(1, run.detectorDataList[0].deviceChannel);
+                Assert.Equal(1, run.usedDetectorList[0].channelIndexIn_Device);
+            }
+
+            ui.CancelNewSequence = true;
+            Assert.Null(NewSequence(ui, main, 1, 1, 5));
+            Assert.Empty(Files(ui.Folder));
+        });
+    }
+
+    [Fact]
     public void OpeningADamagedSequenceGivesTheLoadingError()
     {
         Ui.Run(ui =>

@@ -18,6 +18,7 @@ public class Ui
     public string Folder;
     public int Samples = 1, Runs = 1, RunTime = 1;
     public bool CancelNewSequence;
+    public int ConfiguredChannel;
     public DialogResult MessageAnswer = DialogResult.Yes;
     public readonly List<string> Messages = new List<string>();
     private System.Windows.Forms.Timer answerer;
@@ -70,6 +71,11 @@ public class Ui
                 var buttons = (MessageBoxButtons)form.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
                 form.DialogResult = buttons == MessageBoxButtons.OK ? DialogResult.OK : MessageAnswer;
             }
+            else if (form is SequenceConfigurations_Form configurations)
+            {
+                configurations.channel.Value = ConfiguredChannel;
+                configurations.ok.PerformClick();
+            }
             else if (form is SetNewSequenceForm newSequence)
             {
                 newSequence.samples.Value = Samples;
@@ -115,8 +121,9 @@ public class Ui
     /// <summary>Opens a new or existing sequence in its window, the way the main window's menu does.</summary>
     public SequenceForm OpenSequence(MainForm main, SequenceForm.enum_OpenOrNew openOrNew)
     {
+        var before = new List<Form>(AllForms());
         Click(main, openOrNew == SequenceForm.enum_OpenOrNew.New ? "barButtonItem_NewSequence" : "barButtonItem_OpenSequence");
-        foreach (Form f in AllForms()) if (f is SequenceForm s && s.Visible && !s.IsDisposed && s.loaded) return s;
+        foreach (Form f in AllForms()) if (f is SequenceForm s && !before.Contains(s) && s.Visible && !s.IsDisposed) return s;
         return null;
     }
 
