@@ -79,7 +79,7 @@ Module WebServer
             Console.WriteLine(request(0) & " " & pathPart & " -> " & status)
             Dim content() As Byte = Encoding.UTF8.GetBytes(reply)
             Dim head() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Type: text/plain; charset=utf-8" & vbCrLf &
-                                                       "Content-Length: " & content.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                                       "Content-Length: " & content.Length & vbCrLf & "Connection: close" & vbCrLf & "Proxy-Connection: close" & vbCrLf & vbCrLf)
             stream.Write(head, 0, head.Length)
             If request(0) <> "HEAD" Then stream.Write(content, 0, content.Length)
         End Using
