@@ -50,6 +50,9 @@ public class SequenceTests
             var main = new MainForm();
             main.Show();
             SequenceForm form = NewSequence(ui, main, 1, 3, 5);
+            Ui.Click(form, "Start");
+            Assert.Equal(main.language == MainForm.enum_Language.English ? " No detector available " : " 無偵檢器 ", ui.Messages.Single());
+            Assert.Null(form.curSequence.startToRun);
             form.bandedGridView_Sequence.FocusedRowHandle = 0;
             Ui.Click(form, "Delete_SampleRun");
             Assert.Equal(new[] { "S1/1/2", "S1/2/2" }, Names(form));
