@@ -51,6 +51,22 @@ Public Class WebServerTests
     End Sub
 
     <Fact>
+    Public Sub TheTestMailSendsTheSampleReportToTheTrackAddress()
+        My.MySettings.Default.lapMail = True
+        My.MySettings.Default.mailAddress = "track@example.org"
+        Try
+            Assert.True(My.MyProject.Forms.FormMain.TestMail())
+        Finally
+            My.MySettings.Default.lapMail = False
+            My.MySettings.Default.mailAddress = ""
+        End Try
+        Dim mail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(mFolder, "mail")).Single())
+        Assert.Contains("To: track@example.org", mail)
+        Assert.Contains("TP Num: #XXXXXXX", mail)
+        Assert.Contains("LAP 005  00:00.000   0.000", mail)
+    End Sub
+
+    <Fact>
     Public Sub ADriverWithoutAMailAddressGetsNoMail()
         Dim lapData As New CLapData
         lapData.SetPassData("2026-12-15 16:50:00", 4002, 61000000, 10, 20)
