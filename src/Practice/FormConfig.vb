@@ -7,17 +7,22 @@ Public Class FormConfig
     ''' The serial port that comPortID points at among the ports of this PC.
     ''' </summary>
     Public Function GetComportName() As String
-        Dim names() As String = SerialPort.GetPortNames()
-        Array.Sort(names)
+        Dim names() As String = PortNames()
         If My.Settings.comPortID >= 0 And My.Settings.comPortID < names.Length Then
             Return names(My.Settings.comPortID)
         End If
         Return "COM" & (My.Settings.comPortID + 1).ToString
     End Function
 
-    Private Sub FormConfig_Load(sender As Object, e As EventArgs) Handles Me.Load
+    ''' <summary>The serial ports of this PC in name order; comPortID indexes this list.</summary>
+    Private Function PortNames() As String()
         Dim names() As String = SerialPort.GetPortNames()
         Array.Sort(names)
+        Return names
+    End Function
+
+    Private Sub FormConfig_Load(sender As Object, e As EventArgs) Handles Me.Load
+        Dim names() As String = PortNames()
         ComboBoxComPort.Items.Clear()
         ComboBoxComPort.Items.AddRange(names)
         If My.Settings.comPortID < names.Length Then ComboBoxComPort.SelectedIndex = My.Settings.comPortID

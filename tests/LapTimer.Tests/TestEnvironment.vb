@@ -81,17 +81,23 @@ Public Module TestEnvironment
         Return port
     End Function
 
+    ''' <summary>Starts a stand-in program beside the tests under Mono and waits for its first line (it listens).</summary>
+    Private Function StartStandIn(ByVal exeName As String, ByVal arguments As String) As Process
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(TestEnvironment).Assembly.Location), exeName)
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & arguments)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Dim standIn As Process = Process.Start(info)
+        standIn.StandardOutput.ReadLine()
+        Return standIn
+    End Function
+
     ''' <summary>Starts the decoder stand-in on a free port with the given input and points COM1 at it.</summary>
     Public Function StartDecoder(ByVal input As String, ByVal id As String, ByVal speed As Integer) As Process
         Dim port As Integer = FreePort()
         Dim inputFile As String = Path.Combine(Folder, "decoder-" & port & ".txt")
         File.WriteAllText(inputFile, input)
-        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(TestEnvironment).Assembly.Location), "Decoder.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & inputFile & """ --port " & port & " --id " & id & " --speed " & speed)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        Dim decoder As Process = Process.Start(info)
-        decoder.StandardOutput.ReadLine()
+        Dim decoder As Process = StartStandIn("Decoder.exe", """" & inputFile & """ --port " & port & " --id " & id & " --speed " & speed)
         Environment.SetEnvironmentVariable("PRACTICE_DECODER_PORT", port.ToString)
         Return decoder
     End Function
@@ -102,12 +108,7 @@ Public Module TestEnvironment
         Dim port As Integer = FreePort()
         folderOut = Path.Combine(Folder, "web-" & port)
         Directory.CreateDirectory(folderOut)
-        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(TestEnvironment).Assembly.Location), "WebServer.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --dir """ & folderOut & """")
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        Dim server As Process = Process.Start(info)
-        server.StandardOutput.ReadLine()
+        Dim server As Process = StartStandIn("WebServer.exe", "--port " & port & " --dir """ & folderOut & """")
         Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & port)
         Return server
     End Function
