@@ -173,7 +173,6 @@ namespace Practice
             for (int i = 0; i < sampleRunList.Count && !askedToStop; i++)
             {
                 SampleRun sampleRun = sampleRunList[i];
-                sampleRun.loaded_sampleRunForm.Reset();
                 sequenceForm.Invoke(sequenceForm.openOrCloseSampleRunForm_Delegate, new object[] { sampleRun, true });
                 while (!sampleRun.loaded_sampleRunForm.WaitOne(100, false)) { if (askedToStop) break; }
                 if (askedToStop) break;

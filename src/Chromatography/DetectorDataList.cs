@@ -339,7 +339,7 @@ namespace Practice
                 }
             }
             tobeExclusivelyUsed.ReleaseMutex();
-            if (deiceQuantityChanged)
+            if (deiceQuantityChanged && thisSampleRun.sampleRunForm != null)
             {
                 thisSampleRun.sampleRunForm.BeginInvoke (thisSampleRun.sampleRunForm.update_Contents_Delegate);
 

@@ -26,9 +26,9 @@ namespace Practice
                 chinese ? "進行時間 (分)" : "Run time (min)", runTime);
             ok.Click += (s, e) =>
             {
-                sampleCount = (int)samples.Value;
-                sampleRunCount = (int)runs.Value;
-                sampleRunTime = (float)runTime.Value;
+                sampleCount = (int)DialogLayout.TypedValue(samples);
+                sampleRunCount = (int)DialogLayout.TypedValue(runs);
+                sampleRunTime = (float)DialogLayout.TypedValue(runTime);
             };
         }
     }
@@ -63,8 +63,8 @@ namespace Practice
         {
             Sequence sequence = sequenceForm.curSequence;
             Used_Device detector = sequence.usedDetectorList[0];
-            detector.PCInterfacePos = (int)position.Value;
-            detector.ChannelIndexIn_Device = (int)channel.Value;
+            detector.PCInterfacePos = (int)DialogLayout.TypedValue(position);
+            detector.ChannelIndexIn_Device = (int)DialogLayout.TypedValue(channel);
             detector.Auto_DoPeakIdentification = autoPeaks.Checked;
             sequence.MemberModified = true;
             sequence.CheckToUpdateDetectorDataList_ForAll_SampleRuns();
@@ -104,6 +104,17 @@ namespace Practice
             form.MaximizeBox = form.MinimizeBox = false;
             form.AutoSize = true;
             form.AutoSizeMode = AutoSizeMode.GrowAndShrink;
+        }
+
+        /// <summary>The box's value with the number typed into it taken in (Mono keeps a typed number out of Value).</summary>
+        public static decimal TypedValue(NumericUpDown box)
+        {
+            decimal typed;
+            if (decimal.TryParse(box.Text, out typed))
+            {
+                box.Value = Math.Max(box.Minimum, Math.Min(box.Maximum, typed));
+            }
+            return box.Value;
         }
     }
 }

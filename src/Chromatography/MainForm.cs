@@ -419,7 +419,7 @@ namespace Practice
 			// set this Main UI as full screen:
 			WindowState = FormWindowState.Maximized;
 			this.Text = textBase;
-			// Needs Images\Practice.jpg under the directory read in the constructor;
+			// Needs Images/Practice.jpg under the directory read in the constructor;
 			// Image.FromFile throws if the file is absent.
 			System.Drawing.Image returnImage = System.Drawing.Image.FromFile(systemDirectory + "/Images/Practice.jpg");
 			// The picture is scaled once to the client size at this point, e.g. a 1920x1000 client
@@ -506,8 +506,8 @@ namespace Practice
 
 		private void barButtonItem_AboutPractice_ItemClick(object sender, DevExpress.XtraBars.ItemClickEventArgs e)
 		{
-			// The page opens with the shell's default handler for .htm files.
-			System.Diagnostics.Process.Start("Images/Practice.htm");// relative to this.systemDirectory;
+			// The page opens with the desktop's opener for .htm files.
+			System.Diagnostics.Process.Start("xdg-open", "Images/Practice.htm");// relative to this.systemDirectory;
 		}
 	}
 }

@@ -1739,8 +1739,18 @@ namespace Practice
 			}
 
 			this.Update();
+			for(int i = 0; i < curSampleRunList.Count; i++)
+			{
+				curSampleRunList[i].CheckToLoadedFormFile();
+				curSampleRunList[i].MemberModified = true;
+			}
 			curSequence.FolderToSaveTo=selectFolderString;
+			curSequence.MemberModified = true;
 			curSequence.Serialize();
+			for(int i = 0; i < curSampleRunList.Count; i++)
+			{
+				curSampleRunList[i].CheckToReleaseFromFile();
+			}
 			this.Text = mainForm.textBase +" - "+selectFolderString;
 			ongralText = this.Text;
 			this.progressbarControl_barEditItem.EditValue = 0;
@@ -2115,7 +2125,7 @@ namespace Practice
 
 		private void AboutPractice_ItemClick_1(object sender, DevExpress.XtraBars.ItemClickEventArgs e)
 		{
-			System.Diagnostics.Process.Start("Images/Practice.htm");
+			System.Diagnostics.Process.Start("xdg-open", "Images/Practice.htm");
 		}
 	}
 }

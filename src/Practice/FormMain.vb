@@ -761,10 +761,10 @@ Public Class FormMain
     Private Sub DataGridView2_CellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView2.CellClick
         Try
 
-            If DataGridView2.SelectedRows.Count > 0 Then
+            If e.RowIndex >= 0 Then
                 dataGridClicked2 = True
                 dataGridClicked3 = False
-                UpdateView3(CStr(DataGridView2.SelectedRows(0).Cells("session_id").Value))
+                UpdateView3(CStr(DataGridView2.Rows(e.RowIndex).Cells("session_id").Value))
                 UpdateChartLap3()
             End If
         Catch ex As Exception
@@ -930,7 +930,7 @@ Public Class FormMain
             If TypeOf ComboBoxMainClassSelect.SelectedItem Is DBNull Then
                 ViewClass = "< ALL >"
             Else
-                ViewClass = CStr(ComboBoxMainClassSelect.SelectedItem)
+                ViewClass = ComboBoxMainClassSelect.Text
             End If
 
             ' BestLap is the lowest session best among sessions with laps, converted from
@@ -1035,6 +1035,7 @@ Public Class FormMain
             Dim SelectedFlg As Boolean = False
             For i = 0 To DataGridView1.Rows.Count - 1
                 If DataGridView1.Rows(i).Cells("TPNum").Value = selectPos Then
+                    DataGridView1.ClearSelection()
                     DataGridView1.Rows(i).Selected = True
                     SelectedFlg = True
                 End If
@@ -1067,6 +1068,7 @@ Public Class FormMain
             ' prefix and any regex characters in it act as such. Only the first matching row is
             ' selected.
             If Regex.IsMatch(DataGridView1.Rows(i).Cells("TPNum").Value.ToString(), "^" & strSearch) Then
+                DataGridView1.ClearSelection()
                 DataGridView1.Rows(i).Selected = True
                 DataGridView1.FirstDisplayedScrollingRowIndex = i
                 Exit For
@@ -1713,8 +1715,9 @@ Public Class FormMain
 
 
     Public Sub PrintPassing(ByVal pClassName As String, ByVal pDriverName As String, ByVal pLapTime As Double)
-        ' Height 28 overrides the designer's 21 for rows added from here on.
-        DataGridViewPass.RowTemplate.Height = 28
+        ' Height 36 overrides the designer's 21 for rows added from here on; Mono draws the 20-pt
+        ' name and time only in rows this tall.
+        DataGridViewPass.RowTemplate.Height = 36
         DataGridViewPass.Rows.Add(pClassName, pDriverName, pLapTime.ToString("0.000"))
         ' Only the five newest passings are kept; the oldest row is dropped after each add beyond
         ' that.

@@ -43,6 +43,7 @@ Module Sound
             Dim filePas As String = "wave/pass.wav"
             ' File.Existsメソッドでpathファイルが存在するか調べる
             If System.IO.File.Exists(filePas) Then
+                PlayerPass.Stream = Nothing
                 PlayerPass.SoundLocation = filePas
                 PlayerPass.Load()
                 PlayerPass.Play()
@@ -55,6 +56,7 @@ Module Sound
             Dim filePas As String = "wave/" & Lang & "/start.wav"
             ' File.Existsメソッドでpathファイルが存在するか調べる
             If System.IO.File.Exists(filePas) Then
+                PlayerPass.Stream = Nothing
                 PlayerPass.SoundLocation = filePas
                 PlayerPass.Load()
                 PlayerPass.PlaySync()

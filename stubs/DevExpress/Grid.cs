@@ -52,7 +52,12 @@ namespace DevExpress.XtraGrid
         public object DataSource
         {
             get { return dataSource; }
-            set { dataSource = value; RefreshDataSource(); }
+            set
+            {
+                if (Table.IsCurrentCellInEditMode) Table.CancelEdit();
+                dataSource = value;
+                RefreshDataSource();
+            }
         }
 
         internal IList Rows => dataSource as IList;
@@ -307,10 +312,14 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         {
             DataGridView t = grid.Table;
             if (!t.IsCurrentCellInEditMode || ValidatingEditor == null) return;
+            if (Convert.ToString(e.FormattedValue) == Convert.ToString(Read(e.RowIndex, e.ColumnIndex))) return;
             var args = new BaseContainerValidateEditorEventArgs(e.FormattedValue);
             ValidatingEditor(this, args);
-            t.Rows[e.RowIndex].ErrorText = args.Valid ? "" : args.ErrorText;
-            if (!args.Valid) e.Cancel = true;
+            if (!args.Valid)
+            {
+                if (args.ErrorText != "") MessageBox.Show(t, args.ErrorText);
+                e.Cancel = true;
+            }
         }
     }
 }
