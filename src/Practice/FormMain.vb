@@ -930,7 +930,7 @@ Public Class FormMain
             If TypeOf ComboBoxMainClassSelect.SelectedItem Is DBNull Then
                 ViewClass = "< ALL >"
             Else
-                ViewClass = ComboBoxMainClassSelect.Text
+                ViewClass = CStr(ComboBoxMainClassSelect.SelectedItem)
             End If
 
             ' BestLap is the lowest session best among sessions with laps, converted from
@@ -2056,9 +2056,9 @@ Public Class FormMain
 
     End Sub
 
-    Private Sub ComboBoxMainClassSelect_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBoxMainClassSelect.TextChanged
+    Private Sub ComboBoxMainClassSelect_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBoxMainClassSelect.TextChanged, ComboBoxMainClassSelect.SelectedIndexChanged
         ' Calls the tick directly so the new class filter applies without waiting for the next
-        ' interval.
+        ' interval. Mono raises no TextChanged when an item is chosen, only SelectedIndexChanged.
         View1Dirty = True
         TimerView1_Tick(Me, e)
     End Sub

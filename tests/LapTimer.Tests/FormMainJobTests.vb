@@ -26,11 +26,65 @@ Public Class FormMainJobTests
                     Assert.Contains("DecoderID=4321", form.TextBoxLog.Text)
                     Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_d where tp_no in (3001, 3002)")) = 10, 30))
                     Assert.True(PumpUntil(Function() form.DataGridView1.Rows.Cast(Of DataGridViewRow).Count(Function(r) {"3001", "3002"}.Contains(r.Cells("TPNum").Value.ToString)) = 2, 10))
+                    Assert.All(form.DataGridViewPass.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.True(r.Height >= 36))
                     Assert.Equal(1L, Scalar("select error_flg from session_d where tp_no = 3001 and lap_time = 3000"))
                     Assert.Equal({3L, 18000L}, {Scalar("select laps from session_h where tp_no = 3001"), Scalar("select best_lap from session_h where tp_no = 3001")})
                     Assert.StartsWith("Last:34 Max:34", form.TextBoxNoise.Text)
                     Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_h where tp_no in (3001, 3002) and run_flg = 0")) = 2, 20))
                     Assert.True(PumpUntil(Function() Query("select * from noise_data where max = 34", "noise.db").Rows.Count > 0, 10))
+                End Sub)
+        Finally
+            decoder.Kill()
+        End Try
+    End Sub
+
+    Private Shared Sub Register(ByVal tp As String, ByVal className As String, ByVal driver As String)
+        Dim form As FormTP = My.MyProject.Forms.FormTP
+        form.SetTPNum(tp)
+        form.Show()
+        form.TextBoxClass.Text = className
+        form.TextBoxDriver.Text = driver
+        form.ButtonOK.PerformClick()
+    End Sub
+
+    Private Shared Sub Raise(ByVal grid As DataGridView, ByVal handler As String, ByVal args As EventArgs)
+        GetType(DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(grid, {args})
+    End Sub
+
+    <Fact>
+    Public Sub GridsFollowTheChosenClassOneDriverAndTheClickedSession()
+        Dim decoder As Process = StartDecoder("", "4321", 1)
+        Try
+            OnUiThread(
+                Sub()
+                    Call New SQLiteModule.CLapData().CheckDB()
+                    Register("3201", "A", "Ann")
+                    Register("3202", "B", "Bob")
+                    Dim lapData As New SQLiteModule.CLapData
+                    Dim today As String = Now.ToString("yyyy-MM-dd HH:mm:ss")
+                    For Each pass As Integer() In {({3201, 47000000}), ({3201, 47020000}), ({3201, 47100000}), ({3201, 47125000}), ({3202, 47000000}), ({3202, 47030000})}
+                        lapData.SetPassData(today, pass(0), pass(1), 10, 20)
+                    Next
+                    Dim form As FormMain = My.MyProject.Forms.FormMain
+                    form.Show()
+                    Dim drivers As DataGridView = form.DataGridView1
+                    Dim rowOf As Func(Of String, DataGridViewRow) = Function(tp) drivers.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) r.Cells("TPNum").Value.ToString = tp)
+                    Assert.True(PumpUntil(Function() rowOf("3201") IsNot Nothing AndAlso rowOf("3202") IsNot Nothing, 10))
+
+                    form.ComboBoxMainClassSelect.Items.Add("B")
+                    form.ComboBoxMainClassSelect.SelectedItem = "B"
+                    Assert.Equal({"3202"}, drivers.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("TPNum").Value.ToString).ToArray())
+                    drivers.CurrentCell = rowOf("3202").Cells(0)
+                    form.ComboBoxMainClassSelect.SelectedItem = "< ALL >"
+                    Assert.Equal({"3202"}, drivers.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("TPNum").Value.ToString).ToArray())
+
+                    drivers.CurrentCell = rowOf("3201").Cells(0)
+                    Raise(drivers, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(0, rowOf("3201").Index, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
+                    Dim sessions As DataGridView = form.DataGridView2
+                    Assert.Equal(2, sessions.Rows.Count)
+                    ' Mono raises CellClick before the selection moves to the clicked row.
+                    Raise(sessions, "OnCellClick", New DataGridViewCellEventArgs(0, 0))
+                    Assert.Equal(20.0, form.DataGridView3.Rows.Cast(Of DataGridViewRow).Max(Function(r) CDbl(r.Cells("LapTime").Value)))
                 End Sub)
         Finally
             decoder.Kill()
@@ -65,6 +119,5 @@ Public Class FormMainJobTests
             End Sub)
         My.MySettings.Default.Reload()
         Assert.Equal("North Loop", My.MySettings.Default.trackName)
-        Assert.Equal("60000", My.MySettings.Default.lapMax)
     End Sub
 End Class

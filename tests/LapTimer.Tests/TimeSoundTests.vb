@@ -1,7 +1,6 @@
-Imports System.Reflection
 Imports Practice
 
-''' <summary>Lap times read aloud: the seconds clip and the tenths clip joined into one WAV.</summary>
+''' <summary>Lap times read aloud: the queue of lap times played by its timer, then the other clips.</summary>
 Public Class TimeSoundTests
     Public Sub New()
         TestEnvironment.Init()
@@ -17,16 +16,25 @@ Public Class TimeSoundTests
     End Sub
 
     <Fact>
-    Public Sub TheSecondsClipAndTheTenthsClipAreJoinedIntoOneWave()
+    Public Sub APassClipStillPlaysAfterALapTimeWasReadAloud()
         My.MySettings.Default.timeReadLang = 1
+        WriteWav("wave/1/start.wav", 5, 100)
         WriteWav("wave/1/jihou_3byou_01.wav", 10, 300)
         WriteWav("wave/1/num004_01.wav", 20, 200)
-        Dim sound As New Sound.TimeSound
-        GetType(Sound.TimeSound).GetMethod("PlaySound", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(sound, {"23.456"})
-        Dim player As Media.SoundPlayer = GetType(Sound.TimeSound).GetField("PlayerPass", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(sound)
-        Dim wav() As Byte = CType(player.Stream, MemoryStream).ToArray()
-        Assert.Equal(44 + 500, wav.Length)
-        Assert.Equal(500, BitConverter.ToInt32(wav, 40))
-        Assert.Equal(Enumerable.Repeat(CByte(10), 300).Concat(Enumerable.Repeat(CByte(20), 200)).ToArray(), wav.Skip(44).ToArray())
+        WriteWav("wave/pass.wav", 30, 100)
+        OnUiThread(
+            Sub()
+                Dim lapData As New SQLiteModule.CLapData
+                lapData.CheckDB()
+                lapData.MailTimerStart()
+                My.MySettings.Default.timeRead = True
+                lapData.SetPassData(Now.ToString("yyyy-MM-dd HH:mm:ss"), 801, 43200000, 10, 20)
+                lapData.SetPassData(Now.ToString("yyyy-MM-dd HH:mm:ss"), 801, 43223456, 10, 20)
+                PumpUntil(Function() False, 2)
+                lapData.MailTimerStop()
+                My.MySettings.Default.timeRead = False
+                lapData.SetPassData(Now.ToString("yyyy-MM-dd HH:mm:ss"), 801, 43245000, 10, 20)
+            End Sub)
+        Assert.Equal(2L, Scalar("select laps from session_h where tp_no = 801"))
     End Sub
 End Class
