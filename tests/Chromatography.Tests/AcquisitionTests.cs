@@ -36,20 +36,36 @@ public class AcquisitionTests
         ui.Samples = 1; ui.Runs = runs; ui.RunTime = 1;
         SequenceForm form = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.New);
         form.curSequence.sampleList[0].RunTime = 0.1f;
+        form.OpenOrCloseSampleRunForm(form.curSampleRunList[0], true);
         Ui.Click(form, "Start");
         Assert.True(Ui.PumpUntil(() => form.curSequence.startToRun == null || (whileRunning != null && whileRunning(form)), 60));
         Assert.True(Ui.PumpUntil(() => form.curSequence.startToRun == null && !form.deviceIsRunning, 60));
         return form;
     }
 
+    /// <summary>The pixels in which the run's picture differs from that of a run without data.</summary>
+    private static int PixelsDrawnFromData(SampleRun run, SampleRun empty)
+    {
+        var a = (System.Drawing.Bitmap)run.GetImage(new System.Drawing.Rectangle(0, 0, 120, 40));
+        var b = (System.Drawing.Bitmap)empty.GetImage(new System.Drawing.Rectangle(0, 0, a.Width, a.Height));
+        return Enumerable.Range(0, a.Width * a.Height).Count(i => a.GetPixel(i % a.Width, i / a.Width) != b.GetPixel(i % a.Width, i / a.Width));
+    }
+
     [Fact]
-    public void TwoRunsAreAcquiredSavedAndReadBackWithTheirPeaks()
+    public void TwoRunsAreAcquiredShownSavedAsAndReadBackWithTheirPeaks()
     {
         Ui.Run(ui =>
         {
             SequenceForm form = RunSequence(ui, 2);
-            string folder = ui.Folder;
+            for (int i = 0; i < 2; i++)
+            {
+                form.OpenOrCloseSampleRunForm(form.curSampleRunList[i], true);
+                Assert.Equal(2, ((DetectorPeak_UserControl)form.curSampleRunList[i].sampleRunForm.peakList_UC.detectorPeak_UserControlList[0]).listView.Items.Count);
+            }
+            ui.Folder = Ui.NewFolder();
+            Ui.Click(form, "SaveAs");
             SequenceForm opened = ui.OpenSequence(form.mainForm, SequenceForm.enum_OpenOrNew.Open);
+            var emptyRun = new SampleRun(opened.curSampleRunList[0].Get_ParentObject("SampleRunList"));
             for (int i = 0; i < 2; i++)
             {
                 SampleRun run = opened.curSampleRunList[i];
@@ -61,7 +77,7 @@ public class AcquisitionTests
                 Assert.InRange(times[0], 0.025f, 0.035f);
                 Assert.InRange(times[1], 0.065f, 0.075f);
                 Assert.True(data.peakList[0].height > data.peakList[1].height);
-                Assert.NotNull(run.GetImage(new System.Drawing.Rectangle(0, 0, 120, 40)));
+                Assert.True(PixelsDrawnFromData(run, emptyRun) > 20);
                 run.CheckToReleaseFromFile();
             }
         });
@@ -85,6 +101,25 @@ public class AcquisitionTests
             run2.CheckToLoadedFormFile();
             Assert.InRange(run1.detectorDataList[0].detectorPointList.GetMaximumTime(), 0.0001f, 0.09f);
             Assert.Equal(0, run2.detectorDataList[0].detectorPointList.Count);
+        });
+    }
+
+    [Fact]
+    public void StartWithADetectorOnAPositionWithoutACardIsRefused()
+    {
+        Ui.Run(ui =>
+        {
+            Environment.SetEnvironmentVariable("MP9401_SIGNAL", SignalFile());
+            var main = new MainForm();
+            main.Show();
+            ui.Folder = Ui.NewFolder();
+            SequenceForm form = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.New);
+            ui.ConfiguredPosition = 3;
+            Ui.Click(form, "SequenceConfigurations_barButtonItem");
+            Ui.Click(form, "Start");
+            Assert.True(Ui.PumpUntil(() => ui.Messages.Count > 0 && !form.deviceIsRunning, 10));
+            Assert.Equal("部份或全部樣品測試內所指定的部份或全部的偵檢器來源不存在, 已被變更", ui.Messages.Single());
+            Assert.Null(form.curSequence.startToRun);
         });
     }
 

@@ -24,6 +24,32 @@ public class MainWindowTests
     }
 
     [Fact]
+    public void SupportAndAboutHandTheirPageToTheDesktopsOpener()
+    {
+        string bin = Ui.NewFolder(), record = Path.Combine(bin, "opened"), path = Environment.GetEnvironmentVariable("PATH");
+        File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh\necho \"$@\" >> '" + record + "'\n");
+        System.Diagnostics.Process.Start("chmod", "+x " + Path.Combine(bin, "xdg-open")).WaitForExit();
+        Environment.SetEnvironmentVariable("PATH", bin + ":" + path);
+        try
+        {
+            Ui.Run(ui =>
+            {
+                var main = new MainForm();
+                main.Show();
+                Ui.Click(main, "barButtonItem_AboutPractice");
+                ui.Folder = Ui.NewFolder();
+                Ui.Click(ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.New), "AboutPractice");
+                Assert.True(Ui.PumpUntil(() => File.Exists(record) && File.ReadAllLines(record).Length == 2, 10));
+            });
+            Assert.Equal(new[] { "Images/Practice.htm", "Images/Practice.htm" }, File.ReadAllLines(record));
+        }
+        finally
+        {
+            Environment.SetEnvironmentVariable("PATH", path);
+        }
+    }
+
+    [Fact]
     public void LanguageSwitchesCaptionsAndRefusesAValueNotInTheList()
     {
         Ui.Run(ui =>

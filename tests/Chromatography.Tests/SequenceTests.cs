@@ -64,6 +64,7 @@ public class SequenceTests
             Ui.Click(form, "Add_Sample");
             Assert.Equal(new[] { "S1/1/3", "S1/2/3", "S1/3/3", "New/1/3", "New/2/3", "New/3/3" }, Names(form));
             form.bandedGridView_Sequence.FocusedRowHandle = 4;
+            Ui.Grid(form).BeginEdit(true);
             Ui.Click(form, "Delete_Sample");
             Assert.Equal(new[] { "S1/1/3", "S1/2/3", "S1/3/3" }, Names(form));
             Assert.DoesNotContain("New_R1.sru", Files(ui.Folder));
@@ -91,16 +92,20 @@ public class SequenceTests
                 if (!ok) grid.CancelEdit();
                 return ok;
             };
+            Assert.True(edit(0, 0, "S1"));
+            Assert.Empty(ui.Messages);
             Assert.False(edit(0, 0, "S2"));
-            Assert.Equal(" file with same name exists", grid.Rows[0].ErrorText);
+            Assert.Equal(new[] { "Sure to change name？", " file with same name exists" }, ui.Messages);
             Assert.False(edit(0, 1, "300"));
-            Assert.Equal("Values are limited between 0 and 200", grid.Rows[0].ErrorText);
+            Assert.Equal("Values are limited between 0 and 200", ui.Messages.Last());
             Assert.True(edit(0, 0, "Blank"));
             Assert.Equal("Blank", form.curSequence.sampleList[0].Name);
             Assert.Contains("Blank_R1.sru", Files(ui.Folder));
             Assert.DoesNotContain("S1_R1.sru", Files(ui.Folder));
             Assert.True(edit(0, 1, "12"));
             Assert.Equal(12f, form.curSequence.sampleList[0].RunTime);
+            Ui.Click(form, "Save");
+            Assert.Equal(12f, ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open).curSequence.sampleList[0].RunTime);
         });
     }
 
@@ -112,9 +117,11 @@ public class SequenceTests
             var main = new MainForm();
             main.Show();
             SequenceForm form = NewSequence(ui, main, 2, 1, 5);
+            ui.ConfiguredPosition = 2;
             ui.ConfiguredChannel = 1;
             Ui.Click(form, "SequenceConfigurations_barButtonItem");
             SequenceForm opened = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open);
+            Assert.Equal(2, opened.curSequence.usedDetectorList[0].pCInterfacePos);
             Assert.Equal(1, opened.curSequence.usedDetectorList[0].channelIndexIn_Device);
             foreach (SampleRun run in new[] { opened.curSampleRunList[0], opened.curSampleRunList[1] })
             {

@@ -18,7 +18,7 @@ public class Ui
     public string Folder;
     public int Samples = 1, Runs = 1, RunTime = 1;
     public bool CancelNewSequence;
-    public int ConfiguredChannel;
+    public int ConfiguredPosition, ConfiguredChannel;
     public DialogResult MessageAnswer = DialogResult.Yes;
     public readonly List<string> Messages = new List<string>();
     private System.Windows.Forms.Timer answerer;
@@ -73,7 +73,8 @@ public class Ui
             }
             else if (form is SequenceConfigurations_Form configurations)
             {
-                configurations.channel.Value = ConfiguredChannel;
+                configurations.position.Text = ConfiguredPosition.ToString();
+                configurations.channel.Text = ConfiguredChannel.ToString();
                 configurations.ok.PerformClick();
             }
             else if (form is SetNewSequenceForm newSequence)
