@@ -9,14 +9,8 @@ Imports System.Threading
 
 Namespace System.IO.Ports
 
-    Public Enum SerialData
-        Chars = 1
-        Eof = 2
-    End Enum
-
     Public Class SerialDataReceivedEventArgs
         Inherits EventArgs
-        Public ReadOnly Property EventType As SerialData = SerialData.Chars
     End Class
 
     Public Delegate Sub SerialDataReceivedEventHandler(ByVal sender As Object, ByVal e As SerialDataReceivedEventArgs)
@@ -35,9 +29,6 @@ Namespace System.IO.Ports
         Private mStream As Stream
         Private ReadOnly mLines As New Queue(Of String)
         Private ReadOnly mBuffer As New StringBuilder
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(ByVal container As IContainer)
             container.Add(Me)

@@ -47,13 +47,17 @@ Public Class FormMainJobTests
         form.ButtonOK.PerformClick()
     End Sub
 
-    Private Shared Sub Raise(ByVal grid As DataGridView, ByVal handler As String, ByVal args As EventArgs)
-        GetType(DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(grid, {args})
+    ''' <summary>Raises a control's event as the user's click does, through its protected On… method.</summary>
+    Private Shared Sub Raise(ByVal control As Control, ByVal handler As String, ByVal args As EventArgs)
+        control.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(control, {args})
     End Sub
 
     <Fact>
-    Public Sub GridsFollowTheChosenClassOneDriverAndTheClickedSession()
+    Public Sub GridsAndChartsFollowTheFiltersTheChosenDriverAndSessionOnTheChosenPort()
         Dim decoder As Process = StartDecoder("", "4321", 1)
+        Dim decoderPort As Integer = CInt(Environment.GetEnvironmentVariable("PRACTICE_DECODER_PORT"))
+        Environment.SetEnvironmentVariable("PRACTICE_DECODER_PORT", (decoderPort - 1).ToString)
+        My.MySettings.Default.comPortID = 1
         Try
             OnUiThread(
                 Sub()
@@ -61,12 +65,18 @@ Public Class FormMainJobTests
                     Register("3201", "A", "Ann")
                     Register("3202", "B", "Bob")
                     Dim lapData As New SQLiteModule.CLapData
+                    lapData.SetPassData("2020-01-01 10:00:00", 3201, 36000000, 10, 20)
+                    lapData.SetPassData("2020-01-01 10:00:22", 3201, 36022000, 10, 20)
                     Dim today As String = Now.ToString("yyyy-MM-dd HH:mm:ss")
                     For Each pass As Integer() In {({3201, 47000000}), ({3201, 47020000}), ({3201, 47100000}), ({3201, 47125000}), ({3202, 47000000}), ({3202, 47030000})}
                         lapData.SetPassData(today, pass(0), pass(1), 10, 20)
                     Next
                     Dim form As FormMain = My.MyProject.Forms.FormMain
                     form.Show()
+                    Assert.Equal("COM2", form.SerialPortDecoder.PortName)
+                    Assert.True(form.SerialPortDecoder.IsOpen)
+                    form.CheckBoxToday.Checked = False
+                    Raise(form.CheckBoxToday, "OnClick", EventArgs.Empty)
                     Dim drivers As DataGridView = form.DataGridView1
                     Dim rowOf As Func(Of String, DataGridViewRow) = Function(tp) drivers.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) r.Cells("TPNum").Value.ToString = tp)
                     Assert.True(PumpUntil(Function() rowOf("3201") IsNot Nothing AndAlso rowOf("3202") IsNot Nothing, 10))
@@ -82,11 +92,59 @@ Public Class FormMainJobTests
                     Raise(drivers, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(0, rowOf("3201").Index, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
                     Dim sessions As DataGridView = form.DataGridView2
                     Assert.Equal(2, sessions.Rows.Count)
+                    Assert.Equal(2, form.ChartLap2.Series(0).Points.Count)
                     ' Mono raises CellClick before the selection moves to the clicked row.
                     Raise(sessions, "OnCellClick", New DataGridViewCellEventArgs(0, 0))
                     Assert.Equal(20.0, form.DataGridView3.Rows.Cast(Of DataGridViewRow).Max(Function(r) CDbl(r.Cells("LapTime").Value)))
+                    Assert.Equal(1, form.ChartLap3.Series(0).Points.Count)
+                    Raise(form.CheckBoxToday, "OnClick", EventArgs.Empty)
+                    Raise(drivers, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(0, rowOf("3201").Index, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
+                    Assert.Equal(3, sessions.Rows.Count)
+
+                    Raise(form.ButtonBLChartUpdate, "OnClick", EventArgs.Empty)
+                    Dim series = form.ChartBL.Series.Cast(Of DataVisualization.Charting.Series)
+                    Assert.Equal(2, series.Single(Function(s) s.LegendText = "Ann").Points.Count)
+                    Assert.Equal(1, series.Single(Function(s) s.LegendText = "Bob").Points.Count)
                 End Sub)
         Finally
+            My.MySettings.Default.comPortID = 0
+            decoder.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAsksForThePasswordAndClosesOpenSessionsThenConfigDeletesAllData()
+        Dim decoder As Process = StartDecoder("P 3401 36000.000 40 3" & vbLf & "P 3401 36020.000 41 4", "4321", 20)
+        My.MySettings.Default.shutdownPasswd = True
+        Try
+            OnUiThread(
+                Sub()
+                    Using answerer As New DialogAnswerer
+                        Dim form As FormMain = My.MyProject.Forms.FormMain
+                        form.Show()
+                        Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_h where tp_no = 3401 and run_flg = 1")) = 1, 20))
+                        answerer.Password = "wrong"
+                        form.Close()
+                        Assert.False(form.IsDisposed)
+                        Assert.Equal({My.Resources.MainString1}, answerer.Messages.ToArray())
+                        answerer.Password = My.MySettings.Default.configPasswd
+                        form.Close()
+                        Assert.True(form.IsDisposed)
+                        Assert.Equal(0L, Scalar("select count(*) from session_h where run_flg = 1"))
+
+                        Register("3402", "C", "Cy")
+                        Dim backups As Integer = Directory.GetFiles(".", "lap*-*.db").Length
+                        Dim config As FormConfig = My.MyProject.Forms.FormConfig
+                        config.Show()
+                        config.ButtonDeleteAll.PerformClick()
+                        Assert.Equal(backups + 1, Directory.GetFiles(".", "lap*-*.db").Length)
+                        Assert.Equal(0L, Scalar("select count(*) from session_h"))
+                        Assert.Equal(0L, Scalar("select count(*) from session_d"))
+                        Assert.Equal(1L, Scalar("select count(*) from m_tp where tp_no = '3402'"))
+                    End Using
+                End Sub)
+        Finally
+            My.MySettings.Default.shutdownPasswd = False
             decoder.Kill()
         End Try
     End Sub

@@ -31,11 +31,23 @@ Public Module TestEnvironment
     End Sub
 
     Public Function Query(ByVal sql As String, ByVal Optional file As String = "lap.db") As DataTable
+        Return QueryFile(file, sql)
+    End Function
+
+    ''' <summary>A query on lap.db whose values are passed as the parameters @p0, @p1, …</summary>
+    Public Function QueryValues(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
+        Return QueryFile("lap.db", sql, values)
+    End Function
+
+    Private Function QueryFile(ByVal file As String, ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
         Using con As New SQLiteConnection("Data Source=" & file)
             con.SetPassword("DB_PASSWORD")
             con.Open()
             Dim table As New DataTable
             Using adapter As New SQLiteDataAdapter(sql, con)
+                For i As Integer = 0 To values.Length - 1
+                    adapter.SelectCommand.Parameters.AddWithValue("@p" & i, values(i))
+                Next
                 adapter.Fill(table)
             End Using
             Return table
@@ -72,6 +84,37 @@ Public Module TestEnvironment
         End While
         Return condition()
     End Function
+
+    ''' <summary>
+    ''' Answers the program's modal dialogs on the thread that makes it, as a user would: message
+    ''' boxes with Yes or OK (their texts are kept), the password dialog with Password.
+    ''' </summary>
+    Public Class DialogAnswerer
+        Implements IDisposable
+        Public ReadOnly Messages As New List(Of String)
+        Public Password As String = "0000"
+        Private WithEvents Ticker As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New()
+            Ticker.Start()
+        End Sub
+
+        Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
+            For Each form As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                If form.Visible AndAlso form.GetType().Name = "MessageBoxForm" Then
+                    Messages.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
+                    form.DialogResult = DialogResult.Yes
+                ElseIf form.Visible AndAlso TypeOf form Is Practice.DialogConfigPasswd Then
+                    CType(form, Practice.DialogConfigPasswd).TextBoxPassword.Text = Password
+                    CType(form, Practice.DialogConfigPasswd).OK_Button.PerformClick()
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Ticker.Stop()
+        End Sub
+    End Class
 
     Public Function FreePort() As Integer
         Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)

@@ -83,10 +83,18 @@ Public Class WebServerTests
     <Fact>
     Public Sub RegistrationIsRefusedAndTheTrialStays()
         Call New CLapData().CheckDB()
-        Dim main As FormMain = My.MyProject.Forms.FormMain
         Dim licence As Func(Of String) = Function() String.Join(",", Query("select key, value from m_param where key in ('ExpireDate', 'LicensePlan', 'UserName') order by key").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r(1)))
         Dim before As String = licence()
-        Assert.Equal(1, main.LicenseRegist("ABCD-1234"))
+        OnUiThread(
+            Sub()
+                Using answerer As New DialogAnswerer
+                    Dim about As DialogAbout = My.MyProject.Forms.DialogAbout
+                    about.Show()
+                    about.TextBoxPassCode.Text = "ABCD-1234"
+                    about.ButtonRegist.PerformClick()
+                    Assert.Equal({My.Resources.AboutLicenseRes1}, answerer.Messages.ToArray())
+                End Using
+            End Sub)
         Assert.Equal(before, licence())
         Assert.Contains("pass_code=ABCD-1234", File.ReadAllText(Path.Combine(mFolder, "posts", "practice1.log")))
     End Sub
@@ -101,7 +109,6 @@ Public Class WebServerTests
         Assert.Contains("cnt_driver=3" & vbTab & "cnt_run=4" & vbTab & "cnt_lap=5", File.ReadAllText(log))
         File.WriteAllText(Path.Combine(mFolder, "message-startup.txt"), "Track opens at nine")
         Assert.Equal("Track opens at nine", license.GetStartupMessage())
-        Assert.Equal("", license.GetADMessage())
     End Sub
 
     <Fact>

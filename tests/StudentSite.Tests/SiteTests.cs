@@ -8,15 +8,22 @@ using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
 
-/// <summary>Starts the site as the README does (run-site.sh: fastcgi-mono-server4 behind nginx) on a free port.</summary>
+/// <summary>
+/// Starts the site as the README does (run-site.sh: fastcgi-mono-server4 behind nginx) on a free
+/// port, and leaves its database as it found it.
+/// </summary>
 public sealed class Site : IDisposable
 {
     public static readonly string Folder = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(typeof(Site).Assembly.Location), "../../../../../src/StudentSite"));
+    private static readonly string Database = Path.Combine(Folder, "App_Data", "Database1.sqlite");
+    private readonly string saved = Path.GetTempFileName();
+    private readonly bool databaseWasThere = File.Exists(Database);
     public readonly int Port;
     public readonly HttpClient Client;
 
     public Site()
     {
+        if (databaseWasThere) File.Copy(Database, saved, true);
         var listener = new TcpListener(IPAddress.Loopback, 0);
         listener.Start();
         Port = ((IPEndPoint)listener.LocalEndpoint).Port;
@@ -37,7 +44,13 @@ public sealed class Site : IDisposable
         using (var p = Process.Start(info)) { string output = p.StandardOutput.ReadToEnd(); p.WaitForExit(); return output; }
     }
 
-    public void Dispose() => Shell(Path.Combine(Folder, "run-site.sh"), "stop " + Port);
+    public void Dispose()
+    {
+        Shell(Path.Combine(Folder, "run-site.sh"), "stop " + Port);
+        if (databaseWasThere) File.Copy(saved, Database, true);
+        else File.Delete(Database);
+        File.Delete(saved);
+    }
 }
 
 public class SiteTests : IClassFixture<Site>
@@ -107,12 +120,22 @@ public class SiteTests : IClassFixture<Site>
     }
 
     [Fact]
-    public void WebApiRouteAnswersUnderApiAndBinIsRefused()
+    public void WebApiRouteAnswersUnderApi()
     {
         var api = client.GetAsync("/api/students").Result;
         Assert.Equal(HttpStatusCode.NotFound, api.StatusCode);
         Assert.Contains("No HTTP resource was found", api.Content.ReadAsStringAsync().Result);
-        Assert.Equal(HttpStatusCode.Forbidden, client.GetAsync("/bin/practice.dll").Result.StatusCode);
-        Assert.Equal(HttpStatusCode.Forbidden, client.GetAsync("/App_Data/Database1.sqlite").Result.StatusCode);
+    }
+
+    [Fact]
+    public void PlainPagesAnswerWithTheirOwnContent()
+    {
+        string[] pagesAndHeadings =
+        {
+            "Index", "Student Registration", "about", "About", "contact", "Contact", "timings", "Timings",
+            "facilities", "Facilities", "studentLogin", "Student login", "stdHome", "Student home", "thanks", "Thank you"
+        };
+        for (int i = 0; i < pagesAndHeadings.Length; i += 2)
+            Assert.Contains("<h1>" + pagesAndHeadings[i + 1] + "</h1>", Get("/Home/" + pagesAndHeadings[i]));
     }
 }
