@@ -25,33 +25,58 @@ namespace Practice
 
         public bool MemberModified
         {
-            get { return memberModified; }
+            get
+            {
+                return memberModified;
+            }
             set
             {
                 memberModified = value;
-                if (value) SetOnParent("MemberModified", true);
+                if (value)
+                {
+                    SetOnParent("MemberModified", true);
+                }
             }
         }
 
         public bool MemberModified_InIndependentFiles
         {
-            set { SetOnParent("MemberModified_InIndependentFiles", value); }
+            set
+            {
+                SetOnParent("MemberModified_InIndependentFiles", value);
+            }
         }
 
         private void SetOnParent(string property, bool value)
         {
-            if (parent == null) return;
-            PropertyInfo p = parent.GetType().GetProperty(property);
-            if (p != null && p.CanWrite) p.SetValue(parent, value, null);
+            if (parent == null)
+            {
+                return;
+            }
+            PropertyInfo propertyInfo = parent.GetType().GetProperty(property);
+            if (propertyInfo != null && propertyInfo.CanWrite)
+            {
+                propertyInfo.SetValue(parent, value, null);
+            }
         }
 
         public object Get_ParentObject(string className)
         {
-            if (parent == null) return null;
+            if (parent == null)
+            {
+                return null;
+            }
             Type type = parent.GetType();
-            if (type.Name == className) return parent;
+            if (type.Name == className)
+            {
+                return parent;
+            }
             MethodInfo method = type.GetMethod("Get_ParentObject");
-            return method == null ? null : method.Invoke(parent, new object[] { className });
+            if (method == null)
+            {
+                return null;
+            }
+            return method.Invoke(parent, new object[] { className });
         }
 
         public virtual void Serialize(Stream stream, IFormatter formatter)
@@ -70,20 +95,29 @@ namespace Practice
     [Serializable]
     public class ModiLogList : CC_CollectionBase
     {
-        public ModiLogList(object parent) : base(parent) { }
+        public ModiLogList(object parent)
+            : base(parent)
+        {
+        }
 
         public override void Serialize(Stream stream, IFormatter formatter)
         {
             base.Serialize(stream, formatter);
             formatter.Serialize(stream, Count);
-            foreach (string entry in List) formatter.Serialize(stream, entry);
+            for (int i = 0; i < Count; i++)
+            {
+                formatter.Serialize(stream, (string)List[i]);
+            }
         }
 
         public new bool DeSerialize(Stream stream, IFormatter formatter)
         {
             base.DeSerialize(stream, formatter);
             List.Clear();
-            for (int i = (int)formatter.Deserialize(stream); i > 0; i--) List.Add((string)formatter.Deserialize(stream));
+            for (int i = (int)formatter.Deserialize(stream); i > 0; i--)
+            {
+                List.Add((string)formatter.Deserialize(stream));
+            }
             return true;
         }
     }
@@ -92,10 +126,25 @@ namespace Practice
     [Serializable]
     public class SequenceList : CC_CollectionBase
     {
-        public SequenceList(object parent) : base(parent) { }
         public event System.ComponentModel.ListChangedEventHandler ListChanged;
-        public void OnRecordChanged(System.ComponentModel.ListChangedEventArgs e) { if (ListChanged != null) ListChanged(this, e); }
-        public int IndexOf(object value) { return List.IndexOf(value); }
+
+        public SequenceList(object parent)
+            : base(parent)
+        {
+        }
+
+        public void OnRecordChanged(System.ComponentModel.ListChangedEventArgs e)
+        {
+            if (ListChanged != null)
+            {
+                ListChanged(this, e);
+            }
+        }
+
+        public int IndexOf(object value)
+        {
+            return List.IndexOf(value);
+        }
     }
 
     /// <summary>One sample of a sequence: its name, run time and sample runs.</summary>
@@ -110,21 +159,32 @@ namespace Practice
         private volatile bool askedToStop = false;
         private SampleRun runningSampleRun = null;
 
-        public Sample(object parentSampleList) : base(parentSampleList)
+        public Sample(object parentSampleList)
+            : base(parentSampleList)
         {
             sampleRunList = new SampleRunList(this);
         }
 
         public string Name
         {
-            get { return name; }
-            set { name = value; MemberModified = true; }
+            get
+            {
+                return name;
+            }
+            set
+            {
+                name = value;
+                MemberModified = true;
+            }
         }
 
         /// <summary>The sample's run time in minutes, which each of its runs takes over.</summary>
         public float RunTime
         {
-            get { return runTime; }
+            get
+            {
+                return runTime;
+            }
             set
             {
                 runTime = value;
@@ -140,8 +200,21 @@ namespace Practice
             }
         }
 
-        public int IndexInList { get { return ((SampleList)parent).IndexOf(this); } }
-        public int IndexInList_1_Based { get { return IndexInList + 1; } }
+        public int IndexInList
+        {
+            get
+            {
+                return ((SampleList)parent).IndexOf(this);
+            }
+        }
+
+        public int IndexInList_1_Based
+        {
+            get
+            {
+                return IndexInList + 1;
+            }
+        }
 
         public override void Serialize(Stream stream, IFormatter formatter)
         {
@@ -174,26 +247,44 @@ namespace Practice
             {
                 SampleRun sampleRun = sampleRunList[i];
                 sequenceForm.Invoke(sequenceForm.openOrCloseSampleRunForm_Delegate, new object[] { sampleRun, true });
-                while (!sampleRun.loaded_sampleRunForm.WaitOne(100, false)) { if (askedToStop) break; }
-                if (askedToStop) break;
+                while (sampleRun.loaded_sampleRunForm.WaitOne(100, false) == false)
+                {
+                    if (askedToStop)
+                    {
+                        break;
+                    }
+                }
+                if (askedToStop)
+                {
+                    break;
+                }
                 allowNextSampleRunToRun.Reset();
                 runningSampleRun = sampleRun;
                 sampleRun.detectorDataList.startToRun = new Thread(new ThreadStart(sampleRun.detectorDataList.StartToRun));
                 sampleRun.detectorDataList.startToRun.Start();
                 allowNextSampleRunToRun.WaitOne();
-                while (sampleRun.detectorDataList.startToRun != null) Thread.Sleep(50);
+                while (sampleRun.detectorDataList.startToRun != null)
+                {
+                    Thread.Sleep(50);
+                }
             }
             runningSampleRun = null;
             allowNextSampleRunToRun.Set();
             startToRun = null;
-            if (sequence != null) sequence.allowNextSampleToRun.Set();
+            if (sequence != null)
+            {
+                sequence.allowNextSampleToRun.Set();
+            }
         }
 
         public void StopToRun()
         {
             askedToStop = true;
             SampleRun sampleRun = runningSampleRun;
-            if (sampleRun != null) sampleRun.detectorDataList.StopToRun();
+            if (sampleRun != null)
+            {
+                sampleRun.detectorDataList.StopToRun();
+            }
         }
     }
 
@@ -201,14 +292,51 @@ namespace Practice
     [Serializable]
     public class SampleList : CC_CollectionBase
     {
-        public SampleList(object parent) : base(parent) { }
+        public SampleList(object parent)
+            : base(parent)
+        {
+        }
 
-        public Sample this[int index] { get { return (Sample)List[index]; } set { List[index] = value; } }
-        public int Add(Sample sample) { MemberModified = true; return List.Add(sample); }
-        public void Insert(int index, Sample sample) { List.Insert(index, sample); MemberModified = true; }
-        public void Remove(Sample sample) { List.Remove(sample); MemberModified = true; }
-        public new void Clear() { List.Clear(); MemberModified = true; }
-        public int IndexOf(object value) { return List.IndexOf(value); }
+        public Sample this[int index]
+        {
+            get
+            {
+                return (Sample)List[index];
+            }
+            set
+            {
+                List[index] = value;
+            }
+        }
+
+        public int Add(Sample sample)
+        {
+            MemberModified = true;
+            return List.Add(sample);
+        }
+
+        public void Insert(int index, Sample sample)
+        {
+            List.Insert(index, sample);
+            MemberModified = true;
+        }
+
+        public void Remove(Sample sample)
+        {
+            List.Remove(sample);
+            MemberModified = true;
+        }
+
+        public new void Clear()
+        {
+            List.Clear();
+            MemberModified = true;
+        }
+
+        public int IndexOf(object value)
+        {
+            return List.IndexOf(value);
+        }
 
         /// <summary>With a stream, writes the samples into it; without one, each sample saves its runs' files.</summary>
         public override void Serialize(Stream stream, IFormatter formatter)
@@ -218,7 +346,10 @@ namespace Practice
                 base.Serialize(stream, formatter);
                 formatter.Serialize(stream, Count);
             }
-            for (int i = 0; i < Count; i++) this[i].Serialize(stream, formatter);
+            for (int i = 0; i < Count; i++)
+            {
+                this[i].Serialize(stream, formatter);
+            }
         }
 
         public new bool DeSerialize(Stream stream, IFormatter formatter)
@@ -255,9 +386,41 @@ namespace Practice
             this.subType = subType;
         }
 
-        public int PCInterfacePos { get { return pCInterfacePos; } set { pCInterfacePos = value; } }
-        public int ChannelIndexIn_Device { get { return channelIndexIn_Device; } set { channelIndexIn_Device = value; } }
-        public bool Auto_DoPeakIdentification { get { return auto_DoPeakIdentification; } set { auto_DoPeakIdentification = value; } }
+        public int PCInterfacePos
+        {
+            get
+            {
+                return pCInterfacePos;
+            }
+            set
+            {
+                pCInterfacePos = value;
+            }
+        }
+
+        public int ChannelIndexIn_Device
+        {
+            get
+            {
+                return channelIndexIn_Device;
+            }
+            set
+            {
+                channelIndexIn_Device = value;
+            }
+        }
+
+        public bool Auto_DoPeakIdentification
+        {
+            get
+            {
+                return auto_DoPeakIdentification;
+            }
+            set
+            {
+                auto_DoPeakIdentification = value;
+            }
+        }
 
         public void Serialize(Stream stream, IFormatter formatter)
         {
@@ -281,16 +444,37 @@ namespace Practice
     [Serializable]
     public class Used_DeviceList : CC_CollectionBase
     {
-        public Used_DeviceList(object parent) : base(parent) { }
+        public Used_DeviceList(object parent)
+            : base(parent)
+        {
+        }
 
-        public Used_Device this[int index] { get { return (Used_Device)List[index]; } set { List[index] = value; } }
-        public int Add(Used_Device device) { MemberModified = true; return List.Add(device); }
+        public Used_Device this[int index]
+        {
+            get
+            {
+                return (Used_Device)List[index];
+            }
+            set
+            {
+                List[index] = value;
+            }
+        }
+
+        public int Add(Used_Device device)
+        {
+            MemberModified = true;
+            return List.Add(device);
+        }
 
         public override void Serialize(Stream stream, IFormatter formatter)
         {
             base.Serialize(stream, formatter);
             formatter.Serialize(stream, Count);
-            for (int i = 0; i < Count; i++) this[i].Serialize(stream, formatter);
+            for (int i = 0; i < Count; i++)
+            {
+                this[i].Serialize(stream, formatter);
+            }
         }
 
         public new bool DeSerialize(Stream stream, IFormatter formatter)
@@ -311,11 +495,11 @@ namespace Practice
             List.Clear();
             for (int i = 0; i < other.Count; i++)
             {
-                Used_Device o = other[i];
-                Used_Device device = new Used_Device(this, o.expectedDeviceType, o.subType);
-                device.pCInterfacePos = o.pCInterfacePos;
-                device.channelIndexIn_Device = o.channelIndexIn_Device;
-                device.auto_DoPeakIdentification = o.auto_DoPeakIdentification;
+                Used_Device otherDevice = other[i];
+                Used_Device device = new Used_Device(this, otherDevice.expectedDeviceType, otherDevice.subType);
+                device.pCInterfacePos = otherDevice.pCInterfacePos;
+                device.channelIndexIn_Device = otherDevice.channelIndexIn_Device;
+                device.auto_DoPeakIdentification = otherDevice.auto_DoPeakIdentification;
                 List.Add(device);
             }
             MemberModified = true;
@@ -324,6 +508,12 @@ namespace Practice
 }
 
 // Namespaces that using lines of the first commit's files name; nothing is used from them.
-namespace SampleList { }
-namespace DataObject { }
-namespace OrtecMCB { }
+namespace SampleList
+{
+}
+namespace DataObject
+{
+}
+namespace OrtecMCB
+{
+}

@@ -10,26 +10,46 @@ namespace Practice
         public int sampleCount = 1;
         public int sampleRunCount = 1;
         public float sampleRunTime = 30;
-        public NumericUpDown samples = new NumericUpDown { Minimum = 1, Maximum = 100, Value = 1 };
-        public NumericUpDown runs = new NumericUpDown { Minimum = 1, Maximum = 100, Value = 1 };
-        public NumericUpDown runTime = new NumericUpDown { Minimum = 0, Maximum = 200, Value = 30 };
-        public Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK };
-        public Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel };
+        public NumericUpDown samples;
+        public NumericUpDown runs;
+        public NumericUpDown runTime;
+        public Button ok;
+        public Button cancel;
 
         public SetNewSequenceForm(SequenceForm sequenceForm)
         {
-            bool chinese = sequenceForm.mainForm.language == MainForm.enum_Language.Chinese_Traditional;
-            Text = chinese ? "新增樣品序列" : "New Sample Sequence";
-            DialogLayout.Build(this, ok, cancel,
-                chinese ? "樣品數" : "Samples", samples,
-                chinese ? "每個樣品的測試數" : "Runs per sample", runs,
-                chinese ? "進行時間 (分)" : "Run time (min)", runTime);
-            ok.Click += (s, e) =>
+            samples = new NumericUpDown();
+            samples.Minimum = 1;
+            samples.Maximum = 100;
+            samples.Value = 1;
+            runs = new NumericUpDown();
+            runs.Minimum = 1;
+            runs.Maximum = 100;
+            runs.Value = 1;
+            runTime = new NumericUpDown();
+            runTime.Minimum = 0;
+            runTime.Maximum = 200;
+            runTime.Value = 30;
+            ok = DialogLayout.NewButton("OK", DialogResult.OK);
+            cancel = DialogLayout.NewButton("Cancel", DialogResult.Cancel);
+            if ((int)sequenceForm.mainForm.language == 0)
             {
-                sampleCount = (int)DialogLayout.TypedValue(samples);
-                sampleRunCount = (int)DialogLayout.TypedValue(runs);
-                sampleRunTime = (float)DialogLayout.TypedValue(runTime);
-            };
+                Text = "新增樣品序列";
+                DialogLayout.Build(this, ok, cancel, "樣品數", samples, "每個樣品的測試數", runs, "進行時間 (分)", runTime);
+            }
+            else
+            {
+                Text = "New Sample Sequence";
+                DialogLayout.Build(this, ok, cancel, "Samples", samples, "Runs per sample", runs, "Run time (min)", runTime);
+            }
+            ok.Click += new EventHandler(ok_Click);
+        }
+
+        private void ok_Click(object sender, EventArgs e)
+        {
+            sampleCount = (int)DialogLayout.TypedValue(samples);
+            sampleRunCount = (int)DialogLayout.TypedValue(runs);
+            sampleRunTime = (float)DialogLayout.TypedValue(runTime);
         }
     }
 
@@ -37,26 +57,45 @@ namespace Practice
     public class SequenceConfigurations_Form : Form
     {
         public SequenceForm sequenceForm;
-        public NumericUpDown position = new NumericUpDown { Minimum = 0, Maximum = 11 };
-        public NumericUpDown channel = new NumericUpDown { Minimum = 0, Maximum = 1 };
-        public CheckBox autoPeaks = new CheckBox { AutoSize = true };
-        public Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK };
-        public Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel };
+        public NumericUpDown position;
+        public NumericUpDown channel;
+        public CheckBox autoPeaks;
+        public Button ok;
+        public Button cancel;
 
         public SequenceConfigurations_Form(SequenceForm sequenceForm)
         {
             this.sequenceForm = sequenceForm;
-            bool chinese = sequenceForm.mainForm.language == MainForm.enum_Language.Chinese_Traditional;
-            Text = chinese ? "樣品序列組態" : "Sequence Configurations";
+            position = new NumericUpDown();
+            position.Minimum = 0;
+            position.Maximum = 11;
+            channel = new NumericUpDown();
+            channel.Minimum = 0;
+            channel.Maximum = 1;
+            autoPeaks = new CheckBox();
+            autoPeaks.AutoSize = true;
+            ok = DialogLayout.NewButton("OK", DialogResult.OK);
+            cancel = DialogLayout.NewButton("Cancel", DialogResult.Cancel);
             Used_Device detector = sequenceForm.curSequence.usedDetectorList[0];
             position.Value = detector.pCInterfacePos;
             channel.Value = detector.channelIndexIn_Device;
             autoPeaks.Checked = detector.auto_DoPeakIdentification;
-            DialogLayout.Build(this, ok, cancel,
-                chinese ? "介面位置" : "Interface position", position,
-                chinese ? "通道" : "Channel", channel,
-                chinese ? "自動辨識偵檢峰" : "Automatic peak identification", autoPeaks);
-            ok.Click += (s, e) => Apply();
+            if ((int)sequenceForm.mainForm.language == 0)
+            {
+                Text = "樣品序列組態";
+                DialogLayout.Build(this, ok, cancel, "介面位置", position, "通道", channel, "自動辨識偵檢峰", autoPeaks);
+            }
+            else
+            {
+                Text = "Sequence Configurations";
+                DialogLayout.Build(this, ok, cancel, "Interface position", position, "Channel", channel, "Automatic peak identification", autoPeaks);
+            }
+            ok.Click += new EventHandler(ok_Click);
+        }
+
+        private void ok_Click(object sender, EventArgs e)
+        {
+            Apply();
         }
 
         public void Apply()
@@ -77,9 +116,13 @@ namespace Practice
     {
         public AboutPractice()
         {
+            Label label = new Label();
+            label.Text = "Practice 1.3\nGeneric chromatography data system";
+            label.Dock = DockStyle.Fill;
+            label.TextAlign = ContentAlignment.MiddleCenter;
             Text = "About Practice";
             ClientSize = new Size(360, 90);
-            Controls.Add(new Label { Text = "Practice 1.3\nGeneric chromatography data system", Dock = DockStyle.Fill, TextAlign = ContentAlignment.MiddleCenter });
+            Controls.Add(label);
         }
     }
 
@@ -88,10 +131,18 @@ namespace Practice
         /// <summary>Lays out labelled fields in two columns with OK and Cancel below.</summary>
         public static void Build(Form form, Button ok, Button cancel, params object[] labelsAndFields)
         {
-            var table = new TableLayoutPanel { ColumnCount = 2, AutoSize = true, Dock = DockStyle.Fill, Padding = new Padding(8) };
+            TableLayoutPanel table = new TableLayoutPanel();
+            table.ColumnCount = 2;
+            table.AutoSize = true;
+            table.Dock = DockStyle.Fill;
+            table.Padding = new Padding(8);
             for (int i = 0; i < labelsAndFields.Length; i += 2)
             {
-                table.Controls.Add(new Label { Text = (string)labelsAndFields[i], AutoSize = true, Anchor = AnchorStyles.Left });
+                Label label = new Label();
+                label.Text = (string)labelsAndFields[i];
+                label.AutoSize = true;
+                label.Anchor = AnchorStyles.Left;
+                table.Controls.Add(label);
                 table.Controls.Add((Control)labelsAndFields[i + 1]);
             }
             table.Controls.Add(ok);
@@ -101,9 +152,18 @@ namespace Practice
             form.CancelButton = cancel;
             form.FormBorderStyle = FormBorderStyle.FixedDialog;
             form.StartPosition = FormStartPosition.CenterParent;
-            form.MaximizeBox = form.MinimizeBox = false;
+            form.MaximizeBox = false;
+            form.MinimizeBox = false;
             form.AutoSize = true;
             form.AutoSizeMode = AutoSizeMode.GrowAndShrink;
+        }
+
+        public static Button NewButton(string text, DialogResult result)
+        {
+            Button button = new Button();
+            button.Text = text;
+            button.DialogResult = result;
+            return button;
         }
 
         /// <summary>The box's value with the number typed into it taken in (Mono keeps a typed number out of Value).</summary>

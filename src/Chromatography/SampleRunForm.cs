@@ -13,7 +13,7 @@ namespace Practice
         public SequenceForm sequenceForm;
         public PeakList_UserControl peakList_UC;
         public DetectorCurve_UserControl detectorCurve_UC;
-        private readonly ToolStripStatusLabel statusLabel = new ToolStripStatusLabel("Ready");
+        private ToolStripStatusLabel statusLabel;
 
         public delegate void Update_Contents_Delegate();
         public Update_Contents_Delegate update_Contents_Delegate;
@@ -26,25 +26,45 @@ namespace Practice
             sequenceForm = sampleRun.Get_ParentObject("SequenceForm") as SequenceForm;
             sampleRun.sampleRunForm = this;
             sampleRun.CheckToLoadedFormFile();
-            update_Contents_Delegate = UpdateContents;
-            status_barStaticItemCaptionChange_Delegate = caption => statusLabel.Text = caption;
+            update_Contents_Delegate = new Update_Contents_Delegate(UpdateContents);
+            status_barStaticItemCaptionChange_Delegate = new Status_barStaticItemCaptionChange_Delegate(Status_barStaticItemCaptionChange);
+            InitializeComponent();
+            UpdateContents();
+        }
 
-            ClientSize = new Size(800, 560);
-            detectorCurve_UC = new DetectorCurve_UserControl(sampleRun) { Dock = DockStyle.Fill };
-            peakList_UC = new PeakList_UserControl { Dock = DockStyle.Bottom, Height = 170 };
-            var status = new StatusStrip();
+        private void InitializeComponent()
+        {
+            detectorCurve_UC = new DetectorCurve_UserControl(sampleRun);
+            detectorCurve_UC.Dock = DockStyle.Fill;
+            peakList_UC = new PeakList_UserControl();
+            peakList_UC.Dock = DockStyle.Bottom;
+            peakList_UC.Height = 170;
+            statusLabel = new ToolStripStatusLabel("Ready");
+            StatusStrip status = new StatusStrip();
             status.Items.Add(statusLabel);
+            ClientSize = new Size(800, 560);
             Controls.Add(detectorCurve_UC);
             Controls.Add(peakList_UC);
             Controls.Add(status);
-            UpdateContents();
-            Load += (s, e) => sampleRun.loaded_sampleRunForm.Set();
-            Disposed += (s, e) =>
-            {
-                sampleRun.sampleRunForm = null;
-                sampleRun.loaded_sampleRunForm.Reset();
-                sampleRun.CheckToReleaseFromFile();
-            };
+            Load += new EventHandler(SampleRunForm_Load);
+            Disposed += new EventHandler(SampleRunForm_Disposed);
+        }
+
+        private void Status_barStaticItemCaptionChange(string caption)
+        {
+            statusLabel.Text = caption;
+        }
+
+        private void SampleRunForm_Load(object sender, EventArgs e)
+        {
+            sampleRun.loaded_sampleRunForm.Set();
+        }
+
+        private void SampleRunForm_Disposed(object sender, EventArgs e)
+        {
+            sampleRun.sampleRunForm = null;
+            sampleRun.loaded_sampleRunForm.Reset();
+            sampleRun.CheckToReleaseFromFile();
         }
 
         /// <summary>Shows the run's detectors again: one peak list each, and the curve.</summary>
@@ -62,7 +82,8 @@ namespace Practice
 
         public DetectorCurve_UserControl(SampleRun sampleRun)
         {
-            detectorCurve_DPB = new DetectorCurve_DPB(sampleRun) { Dock = DockStyle.Fill };
+            detectorCurve_DPB = new DetectorCurve_DPB(sampleRun);
+            detectorCurve_DPB.Dock = DockStyle.Fill;
             Controls.Add(detectorCurve_DPB);
         }
     }
@@ -70,7 +91,7 @@ namespace Practice
     /// <summary>Paints the first detector's curve and peaks.</summary>
     public class DetectorCurve_DPB : Panel
     {
-        private readonly SampleRun sampleRun;
+        private SampleRun sampleRun;
         public ManualResetEvent haveToReArrangeLayOut = new ManualResetEvent(true);
         public delegate void Update_DPB_Delegate(int startIdx, int endIdx);
         public Update_DPB_Delegate update_DPB_Delegate;
@@ -80,25 +101,45 @@ namespace Practice
             this.sampleRun = sampleRun;
             DoubleBuffered = true;
             BackColor = Color.White;
-            // A range of new readings (-1, -1: all of them) widens the shown ranges and repaints.
-            update_DPB_Delegate = (start, end) =>
-            {
-                DetectorData data = First();
-                if (data != null) data.InitialDisplayedRanges(null);
-                haveToReArrangeLayOut.Set();
-                Invalidate();
-            };
+            update_DPB_Delegate = new Update_DPB_Delegate(Update_DPB);
         }
 
-        private DetectorData First() { return sampleRun.detectorDataList.Count > 0 ? sampleRun.detectorDataList[0] : null; }
+        // A range of new readings (-1, -1: all of them) widens the shown ranges and repaints.
+        private void Update_DPB(int startIdx, int endIdx)
+        {
+            DetectorData data = First();
+            if (data != null)
+            {
+                data.InitialDisplayedRanges(null);
+            }
+            haveToReArrangeLayOut.Set();
+            Invalidate();
+        }
 
-        protected override void OnResize(EventArgs e) { base.OnResize(e); haveToReArrangeLayOut.Set(); Invalidate(); }
+        private DetectorData First()
+        {
+            if (sampleRun.detectorDataList.Count > 0)
+            {
+                return sampleRun.detectorDataList[0];
+            }
+            return null;
+        }
+
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            haveToReArrangeLayOut.Set();
+            Invalidate();
+        }
 
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
             DetectorData data = First();
-            if (data == null) return;
+            if (data == null)
+            {
+                return;
+            }
             if (haveToReArrangeLayOut.WaitOne(0, false))
             {
                 GraphicRelateds.ReArrangeLayOut_DisplayedCurveList(data.displayedCurveList, null, null, ClientRectangle, data);
@@ -119,7 +160,8 @@ namespace Practice
             detectorPeak_UserControlList.Clear();
             for (int i = 0; i < detectors.Count; i++)
             {
-                var list = new DetectorPeak_UserControl(detectors[i]) { Dock = DockStyle.Fill };
+                DetectorPeak_UserControl list = new DetectorPeak_UserControl(detectors[i]);
+                list.Dock = DockStyle.Fill;
                 detectorPeak_UserControlList.Add(list);
                 Controls.Add(list);
                 list.Update_peakList(DetectorPeak_UserControl.enum_Update_peakList_Purposes.Retrieve_PeakList, false, -1);
@@ -134,15 +176,31 @@ namespace Practice
         public delegate void Update_peakList_Delegate(enum_Update_peakList_Purposes purpose, bool flag, int index);
         public Update_peakList_Delegate update_peakList_Delegate;
         public DetectorData detectorData;
-        public ListView listView = new ListView { Dock = DockStyle.Fill, View = View.Details, FullRowSelect = true };
+        public ListView listView;
 
         public DetectorPeak_UserControl(DetectorData detectorData)
         {
             this.detectorData = detectorData;
-            foreach (string column in new[] { "Peak", "Retention time (min)", "Height (V)", "Area (V·min)", "Start (min)", "End (min)" })
-                listView.Columns.Add(column, 120);
+            listView = new ListView();
+            listView.Dock = DockStyle.Fill;
+            listView.View = View.Details;
+            listView.FullRowSelect = true;
+            string[] titles;
+            SequenceForm sequenceForm = (SequenceForm)detectorData.Get_ParentObject("SequenceForm");
+            if (sequenceForm != null && (int)sequenceForm.mainForm.language == 0)
+            {
+                titles = new string[] { "偵檢峰", "滯留時間 (分)", "高度 (V)", "面積 (V·分)", "起點 (分)", "終點 (分)" };
+            }
+            else
+            {
+                titles = new string[] { "Peak", "Retention time (min)", "Height (V)", "Area (V·min)", "Start (min)", "End (min)" };
+            }
+            for (int i = 0; i < titles.Length; i++)
+            {
+                listView.Columns.Add(titles[i], 120);
+            }
             Controls.Add(listView);
-            update_peakList_Delegate = Update_peakList;
+            update_peakList_Delegate = new Update_peakList_Delegate(Update_peakList);
         }
 
         /// <summary>Shows the detector's current peak list.</summary>
@@ -153,13 +211,19 @@ namespace Practice
             DetectorPeak[] peaks = detectorData.peakList.ToArray();
             for (int i = 0; i < peaks.Length; i++)
             {
-                DetectorPeak p = peaks[i];
-                listView.Items.Add(new ListViewItem(new[]
+                DetectorPeak peak = peaks[i];
+                string start = "";
+                string end = "";
+                if (peak.startIdx < points.Length)
                 {
-                    (i + 1).ToString(), p.retentionTime.ToString("0.000"), p.height.ToString("0.0000"), p.area.ToString("0.0000"),
-                    p.startIdx < points.Length ? points[p.startIdx].time.ToString("0.000") : "",
-                    p.endIdx < points.Length ? points[p.endIdx].time.ToString("0.000") : ""
-                }));
+                    start = points[peak.startIdx].time.ToString("0.000");
+                }
+                if (peak.endIdx < points.Length)
+                {
+                    end = points[peak.endIdx].time.ToString("0.000");
+                }
+                listView.Items.Add(new ListViewItem(new string[] { (i + 1).ToString(), peak.retentionTime.ToString("0.000"),
+                    peak.height.ToString("0.0000"), peak.area.ToString("0.0000"), start, end }));
             }
         }
     }
