@@ -152,15 +152,7 @@ Public Class FormMainJobTests
     <Fact>
     Public Sub RegisterNameSavesTheDriver()
         Call New SQLiteModule.CLapData().CheckDB()
-        OnUiThread(
-            Sub()
-                Dim form As FormTP = My.MyProject.Forms.FormTP
-                form.SetTPNum("3100")
-                form.Show()
-                form.TextBoxClass.Text = "Open"
-                form.TextBoxDriver.Text = "Carol"
-                form.ButtonOK.PerformClick()
-            End Sub)
+        OnUiThread(Sub() Register("3100", "Open", "Carol"))
         Dim info As New SQLiteModule.TPInfo
         info.getTPinfo("3100")
         Assert.Equal({"Carol", "Open"}, {info.DriverName, info.ClassName})
