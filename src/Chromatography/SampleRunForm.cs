@@ -116,6 +116,17 @@ namespace Practice
             Invalidate();
         }
 
+        // The acquisition thread asks for an immediate repaint; the window's own thread paints.
+        public override void Refresh()
+        {
+            if (InvokeRequired)
+            {
+                BeginInvoke(new MethodInvoker(Refresh));
+                return;
+            }
+            base.Refresh();
+        }
+
         private DetectorData First()
         {
             if (sampleRun.detectorDataList.Count > 0)
