@@ -391,18 +391,6 @@ namespace Practice
             {
                 return;
             }
-            float highest = p[0].volts;
-            for (int k = 1; k < n; k++)
-            {
-                if (p[k].volts > highest)
-                {
-                    highest = p[k].volts;
-                }
-            }
-            if (highest - baseline < minimumHeight)
-            {
-                return;
-            }
             int i = 0;
             while (i < n)
             {
