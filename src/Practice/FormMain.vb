@@ -439,15 +439,12 @@ Public Class FormMain
     Private Sub WriteData(ByVal pData As String)
         Try
 
-            If Me.TextBoxLog.InvokeRequired Then
-                Dim d As New SetTextCallback(AddressOf SetDeoderTxt)
-                ' DataReceived runs on a serial-port worker thread. Invoke runs SetDeoderTxt on
-                ' the UI thread and waits for it, so the next line is not read until this one has
-                ' been stored and shown.
-                Me.Invoke(d, New Object() {pData})
-            Else
-                Me.SetDeoderTxt(pData)
-            End If
+            Dim d As New SetTextCallback(AddressOf SetDeoderTxt)
+            ' DataReceived runs on a serial-port worker thread. BeginInvoke runs SetDeoderTxt on
+            ' the UI thread and EndInvoke waits for it, so the next line is not read until this one
+            ' has been stored and shown. Mono's InvokeRequired (which its Invoke also asks) answers
+            ' False while Load still runs, and for a control whose handle is not made yet.
+            Me.EndInvoke(Me.BeginInvoke(d, New Object() {pData}))
         Catch ex As Exception
             License.PostPGStatus("Error", "WriteData  " & ex.Message & pData, 0, 0, 0, LapData.GetParam("UserName"), LapData.GetParam("LicensePlan"), LapData.GetParam("ExpireDate"))
             My.Computer.FileSystem.WriteAllText("Exception.log", "WriteData " & pData & vbCrLf, True, System.Text.Encoding.ASCII)
@@ -762,6 +759,10 @@ Public Class FormMain
         Try
 
             If e.RowIndex >= 0 Then
+                ' Mono raises CellClick before the selection moves: the clicked row is selected
+                ' here, as UpdateView3 and UpdateChartLap3 read SelectedRows(0).
+                DataGridView2.ClearSelection()
+                DataGridView2.Rows(e.RowIndex).Selected = True
                 dataGridClicked2 = True
                 dataGridClicked3 = False
                 UpdateView3(CStr(DataGridView2.Rows(e.RowIndex).Cells("session_id").Value))
@@ -1173,6 +1174,7 @@ Public Class FormMain
             ' Otherwise the last, newest session is selected and scrolled into view.
             If dataGridClicked2 Then
                 Try
+                    DataGridView2.ClearSelection()
                     DataGridView2.Rows(selectPos).Selected = True
                     If i >= 0 And i < DataGridView2.Rows.Count Then
                         DataGridView2.FirstDisplayedScrollingRowIndex = i

@@ -21,9 +21,14 @@ Public Class FormMainJobTests
                     Dim form As FormMain = My.MyProject.Forms.FormMain
                     form.TimerTimeOut.Interval = 500
                     form.TimerNoise.Interval = 1000
+                    ' A slow start: the first passings arrive while Load, after the handshake, still runs.
+                    AddHandler form.TabControlMain.SelectedIndexChanged, Sub() If form.TabControlMain.SelectedIndex = 0 Then Threading.Thread.Sleep(1000)
                     form.Show()
                     Assert.Equal("4321", My.MySettings.Default.decoderID)
                     Assert.Contains("DecoderID=4321", form.TextBoxLog.Text)
+                    ' Fewer passings than the five the passing grid keeps: each of them is in it.
+                    Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_d where tp_no in (3001, 3002)")) >= 2, 30))
+                    Assert.Equal(CLng(Scalar("select count(*) from session_d where tp_no in (3001, 3002)")), CLng(form.DataGridViewPass.Rows.Count))
                     Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_d where tp_no in (3001, 3002)")) = 10, 30))
                     Assert.True(PumpUntil(Function() form.DataGridView1.Rows.Cast(Of DataGridViewRow).Count(Function(r) {"3001", "3002"}.Contains(r.Cells("TPNum").Value.ToString)) = 2, 10))
                     Assert.All(form.DataGridViewPass.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.True(r.Height >= 36))
@@ -68,7 +73,7 @@ Public Class FormMainJobTests
                     lapData.SetPassData("2020-01-01 10:00:00", 3201, 36000000, 10, 20)
                     lapData.SetPassData("2020-01-01 10:00:22", 3201, 36022000, 10, 20)
                     Dim today As String = Now.ToString("yyyy-MM-dd HH:mm:ss")
-                    For Each pass As Integer() In {({3201, 47000000}), ({3201, 47020000}), ({3201, 47100000}), ({3201, 47125000}), ({3202, 47000000}), ({3202, 47030000})}
+                    For Each pass As Integer() In {({3201, 47000000}), ({3201, 47022000}), ({3201, 47042000}), ({3201, 47110000}), ({3201, 47135000}), ({3202, 47000000}), ({3202, 47030000})}
                         lapData.SetPassData(today, pass(0), pass(1), 10, 20)
                     Next
                     Dim form As FormMain = My.MyProject.Forms.FormMain
@@ -93,13 +98,18 @@ Public Class FormMainJobTests
                     Dim sessions As DataGridView = form.DataGridView2
                     Assert.Equal(2, sessions.Rows.Count)
                     Assert.Equal(2, form.ChartLap2.Series(0).Points.Count)
-                    ' Mono raises CellClick before the selection moves to the clicked row.
-                    Raise(sessions, "OnCellClick", New DataGridViewCellEventArgs(0, 0))
-                    Assert.Equal(20.0, form.DataGridView3.Rows.Cast(Of DataGridViewRow).Max(Function(r) CDbl(r.Cells("LapTime").Value)))
-                    Assert.Equal(1, form.ChartLap3.Series(0).Points.Count)
                     Raise(form.CheckBoxToday, "OnClick", EventArgs.Empty)
                     Raise(drivers, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(0, rowOf("3201").Index, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
                     Assert.Equal(3, sessions.Rows.Count)
+                    ' Mono raises CellClick before the selection moves to the clicked row.
+                    Raise(sessions, "OnCellClick", New DataGridViewCellEventArgs(1, 1))
+                    Assert.Equal({20.0}, form.DataGridView3.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells("LapTime").Style.BackColor = Drawing.Color.Yellow).Select(Function(r) CDbl(r.Cells("LapTime").Value)).ToArray())
+                    Assert.Equal(2, form.ChartLap3.Series(0).Points.Count)
+                    ' A passing of the newest session refreshes the grid while it runs.
+                    lapData.SetPassData(today, 3201, 47155000, 10, 20)
+                    form.View1Dirty = True
+                    Assert.True(PumpUntil(Function() sessions.Rows(2).Cells("Laps").Value.ToString = "2", 10))
+                    Assert.Equal({1}, sessions.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToArray())
 
                     Raise(form.ButtonBLChartUpdate, "OnClick", EventArgs.Empty)
                     Dim series = form.ChartBL.Series.Cast(Of DataVisualization.Charting.Series)

@@ -12,6 +12,7 @@ Public Module TestEnvironment
         Directory.CreateDirectory(dir)
         Directory.SetCurrentDirectory(dir)
         With My.MySettings.Default
+            .firstBoot = False
             .lapMin = 5000
             .lapMax = "60000"
             .enableLapD = False
