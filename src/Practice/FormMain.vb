@@ -1265,6 +1265,7 @@ Public Class FormMain
 
             If dataGridClicked3 Then
                 Try
+                    DataGridView3.ClearSelection()
                     DataGridView3.Rows(selectPos).Selected = True
                     If i >= 0 And i < DataGridView3.Rows.Count Then
                         DataGridView3.FirstDisplayedScrollingRowIndex = i

@@ -110,6 +110,15 @@ Public Class FormMainJobTests
                     form.View1Dirty = True
                     Assert.True(PumpUntil(Function() sessions.Rows(2).Cells("Laps").Value.ToString = "2", 10))
                     Assert.Equal({1}, sessions.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToArray())
+                    ' A lap picked in the running session stays the only one selected when a passing rebuilds the lap grid.
+                    Dim laps As DataGridView = form.DataGridView3
+                    Raise(sessions, "OnCellClick", New DataGridViewCellEventArgs(1, 2))
+                    laps.CurrentCell = laps.Rows(1).Cells(1)
+                    Raise(laps, "OnCellClick", New DataGridViewCellEventArgs(1, 1))
+                    lapData.SetPassData(today, 3201, 47175000, 10, 20)
+                    form.View1Dirty = True
+                    Assert.True(PumpUntil(Function() laps.Rows.Count = 4, 10))
+                    Assert.Equal({1}, laps.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToArray())
 
                     Raise(form.ButtonBLChartUpdate, "OnClick", EventArgs.Empty)
                     Dim series = form.ChartBL.Series.Cast(Of DataVisualization.Charting.Series)
