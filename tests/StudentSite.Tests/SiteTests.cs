@@ -10,7 +10,7 @@ using Xunit;
 
 /// <summary>
 /// Starts the site as the README does (run-site.sh: fastcgi-mono-server4 behind nginx) on a free
-/// port, and leaves its database as it found it.
+/// port, logs its client in as an admin, and leaves its database as it found it.
 /// </summary>
 public sealed class Site : IDisposable
 {
@@ -32,11 +32,20 @@ public sealed class Site : IDisposable
         Client = new HttpClient(new HttpClientHandler { AllowAutoRedirect = false }) { BaseAddress = new Uri("http://127.0.0.1:" + Port) };
         for (int i = 0; i < 120; i++)
         {
-            try { if (Client.GetAsync("/Home/Index").Result.StatusCode == HttpStatusCode.OK) return; } catch (AggregateException) { }
+            try { if (Client.GetAsync("/Home/Index").Result.StatusCode == HttpStatusCode.OK) break; } catch (AggregateException) { }
             Thread.Sleep(500);
         }
-        throw new Exception("the site did not start");
+        Shell("-c", "'sqlite3 \"" + Database + "\" \"insert into AdmLogin(UserNameA, PasswordA) values (\\\"tester\\\", \\\"s3cret\\\")\"'");
+        if (LogIn(Client, "s3cret") != "/Home/admHome") throw new Exception("the site did not start");
     }
+
+    public static string LogIn(HttpClient client, string password)
+    {
+        var content = new FormUrlEncodedContent(new[] { new System.Collections.Generic.KeyValuePair<string, string>("userName", "tester"), new System.Collections.Generic.KeyValuePair<string, string>("password", password) });
+        return Target(client.PostAsync("/Home/adminLogin1", content).Result);
+    }
+
+    public static string Target(HttpResponseMessage redirect) => new Uri(new Uri("http://127.0.0.1"), redirect.Headers.Location).AbsolutePath;
 
     public static string Shell(string file, string args)
     {
@@ -61,14 +70,20 @@ public class SiteTests : IClassFixture<Site>
 
     private HttpResponseMessage Post(string path, params string[] fields)
     {
-        var pairs = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<string, string>>();
+        var pairs = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<string, string>> { new System.Collections.Generic.KeyValuePair<string, string>("__RequestVerificationToken", token) };
         for (int i = 0; i < fields.Length; i += 2) pairs.Add(new System.Collections.Generic.KeyValuePair<string, string>(fields[i], fields[i + 1]));
         return client.PostAsync(path, new FormUrlEncodedContent(pairs)).Result;
     }
 
-    private string Target(HttpResponseMessage redirect) => new Uri(client.BaseAddress, redirect.Headers.Location).AbsolutePath;
+    private string token = "";
 
-    private string Get(string path) => client.GetStringAsync(path).Result;
+    /// <summary>Gets a page and keeps the anti-forgery token of its first form.</summary>
+    private string Get(string path)
+    {
+        string page = client.GetStringAsync(path).Result;
+        token = Regex.Match(page, "__RequestVerificationToken\" type=\"hidden\" value=\"([^\"]*)\"").Groups[1].Value;
+        return page;
+    }
 
     private int IdOf(string name) => int.Parse(Regex.Match(Get("/Home/studentsList"), "<td>" + name + "</td>.*?/Home/update/(\\d+)", RegexOptions.Singleline).Groups[1].Value);
 
@@ -76,7 +91,7 @@ public class SiteTests : IClassFixture<Site>
     public void RegisteredStudentsAreListed()
     {
         var added = Post("/Home/AddStudent", "Name", "Ravi", "FName", "Kumar", "Phone", "555-0101", "Email", "ravi@example.org");
-        Assert.Equal("/Home/thanks", Target(added));
+        Assert.Equal("/Home/thanks", Site.Target(added));
         Assert.Contains("<td>Ravi</td><td>Kumar</td><td>555-0101</td><td>ravi@example.org</td>", Get("/Home/studentsList"));
     }
 
@@ -87,36 +102,50 @@ public class SiteTests : IClassFixture<Site>
         int id = IdOf("Sara");
         Assert.Contains("value=\"555-0202\"", Get("/Home/update/" + id));
         var updated = Post("/Home/updateConfirm/" + id, "name", "Sara A", "father", "Ali", "phone", "555-0999", "email", "sara@example.org");
-        Assert.Equal("/Home/studentsList", Target(updated));
-        Assert.Contains("<td>Sara A</td><td>Ali</td><td>555-0999</td>", Get(Target(updated)));
+        Assert.Equal("/Home/studentsList", Site.Target(updated));
+        Assert.Contains("<td>Sara A</td><td>Ali</td><td>555-0999</td>", Get(Site.Target(updated)));
     }
 
     [Fact]
     public void DeleteRemovesTheRecordAndShowsTheList()
     {
         Post("/Home/AddStudent", "Name", "Omar", "FName", "Said", "Phone", "555-0303", "Email", "omar@example.org");
-        var deleted = client.GetAsync("/Home/deleteStudent/" + IdOf("Omar")).Result;
-        Assert.Equal("/Home/studentsList", Target(deleted));
-        Assert.DoesNotContain("<td>Omar</td>", Get(Target(deleted)));
+        int id = IdOf("Omar");
+        Assert.Equal(HttpStatusCode.NotFound, client.GetAsync("/Home/deleteStudent/" + id).Result.StatusCode);
+        Assert.Contains("<td>Omar</td>", Get("/Home/studentsList"));
+        var deleted = Post("/Home/deleteStudent/" + id);
+        Assert.Equal("/Home/studentsList", Site.Target(deleted));
+        Assert.DoesNotContain("<td>Omar</td>", Get(Site.Target(deleted)));
     }
 
     [Fact]
-    public void AdminLoginTakesTheRightPasswordOnly()
+    public void AdminPagesTakeTheRightPasswordOnly()
     {
-        Site.Shell("-c", "'sqlite3 \"" + Site.Folder + "/App_Data/Database1.sqlite\" \"insert into AdmLogin(UserNameA, PasswordA) values (\\\"tester\\\", \\\"s3cret\\\")\"'");
-        Assert.Equal("/Home/admHome", Target(Post("/Home/adminLogin1", "userName", "tester", "password", "s3cret")));
-        Assert.Equal("/Home/adminLogin", Target(Post("/Home/adminLogin1", "userName", "tester", "password", "wrong")));
+        var visitor = new HttpClient(new HttpClientHandler { AllowAutoRedirect = false }) { BaseAddress = client.BaseAddress };
+        foreach (string page in new[] { "studentsList", "admHome", "upload", "update/1" })
+            Assert.Equal("/Home/adminLogin", Site.Target(visitor.GetAsync("/Home/" + page).Result));
+        Assert.Equal("/Home/adminLogin", Site.LogIn(visitor, "wrong"));
+        Assert.Equal(HttpStatusCode.Redirect, visitor.GetAsync("/Home/studentsList").Result.StatusCode);
+        Assert.Equal("/Home/admHome", Site.LogIn(visitor, "s3cret"));
+        Assert.Equal(HttpStatusCode.OK, visitor.GetAsync("/Home/studentsList").Result.StatusCode);
     }
 
     [Fact]
-    public void UploadedFilesLandInImages()
+    public void UploadedPicturesLandInImages()
     {
-        string name = "upload-" + Guid.NewGuid().ToString("N") + ".txt";
-        var form = new MultipartFormDataContent { { new StringContent("uploaded text"), "files", name } };
+        string name = "upload-" + Guid.NewGuid().ToString("N");
+        Get("/Home/upload");
+        var form = new MultipartFormDataContent
+        {
+            { new StringContent(token), "__RequestVerificationToken" },
+            { new StringContent("uploaded picture"), "files", name + ".png" },
+            { new StringContent("<%= 1 %>"), "files", name + ".aspx" }
+        };
         Assert.Equal(HttpStatusCode.OK, client.PostAsync("/Home/Save", form).Result.StatusCode);
         string stored = Path.Combine(Site.Folder, "images", name);
-        Assert.Equal("uploaded text", File.ReadAllText(stored));
-        File.Delete(stored);
+        Assert.Equal("uploaded picture", File.ReadAllText(stored + ".png"));
+        File.Delete(stored + ".png");
+        Assert.False(File.Exists(stored + ".aspx"));
     }
 
     [Fact]

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Web;
 using System.Web.Mvc;
+using System.Web.Security;
 using practice.Models;
 
 
@@ -13,6 +14,7 @@ namespace practice.Controllers
     {
         Database1Entities4 db = new Database1Entities4();
 
+        [Authorize]
         public ActionResult studentsList()
         {
             var studentsList = db.StdRecords.ToList();
@@ -60,16 +62,21 @@ namespace practice.Controllers
             return View();
         }
 
+        [Authorize]
         public ActionResult update(int id)
         {
             var updHome = db.StdRecords.Find(id);
+            if (updHome == null) return HttpNotFound();
             return View(updHome);
 
         }
         [HttpPost]
+        [Authorize]
+        [ValidateAntiForgeryToken]
         public ActionResult updateConfirm(int id)
         {
             var std = db.StdRecords.Find(id);
+            if (std == null) return HttpNotFound();
             var name = Request["name"];
             std.Name = name;
             var fname = Request["father"];
@@ -89,6 +96,7 @@ namespace practice.Controllers
             List<AdmLogin> adm = db.AdmLogins.Where(al => al.UserNameA == username && al.PasswordA == password).ToList();
             if (adm.Count != 0)
             {
+                FormsAuthentication.SetAuthCookie(username, false);
                 return RedirectToAction("admHome");
             }
             else
@@ -98,11 +106,17 @@ namespace practice.Controllers
 
         }
 
+        [HttpPost]
+        [Authorize]
+        [ValidateAntiForgeryToken]
         public ActionResult deleteStudent(int id)
         {
             var del = db.StdRecords.Find(id);
-            db.StdRecords.Remove(del);
-            db.SaveChanges();
+            if (del != null)
+            {
+                db.StdRecords.Remove(del);
+                db.SaveChanges();
+            }
             return RedirectToAction("studentsList");
 
 
@@ -119,20 +133,26 @@ namespace practice.Controllers
             return View();
         }
 
+        [Authorize]
         public ActionResult admHome()
         {
             return View();
         }
+        [Authorize]
         public ActionResult upload()
         {
             return View();
         }
         [HttpPost]
+        [Authorize]
+        [ValidateAntiForgeryToken]
         public ActionResult Save()
         {
+            string[] pictures = { ".jpg", ".jpeg", ".png", ".gif", ".bmp" };
             for(int i=0; i<Request.Files.Count; i++)
             {
                 var file = Request.Files[i];
+                if (!pictures.Contains(Path.GetExtension(file.FileName).ToLowerInvariant())) continue;
                 file.SaveAs(Server.MapPath("~/images/"+Path.GetFileName(file.FileName)));
 
             }
@@ -141,6 +161,12 @@ namespace practice.Controllers
         public ActionResult thanks()
         {
             return View();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) db.Dispose();
+            base.Dispose(disposing);
         }
 
     }
