@@ -122,6 +122,25 @@ namespace Practice
         }
     }
 
+    /// <summary>
+    /// Lets the sequence and run files name only the program's own types and the system's plain
+    /// values (numbers, strings, dates and arrays of numbers).
+    /// </summary>
+    public class ProgramTypesBinder : SerializationBinder
+    {
+        public override Type BindToType(string assemblyName, string typeName)
+        {
+            Assembly own = typeof(ProgramTypesBinder).Assembly;
+            Type type = (new AssemblyName(assemblyName).Name == own.GetName().Name ? own : typeof(object).Assembly).GetType(typeName);
+            if (type == null || type.Assembly != own && !(type.IsPrimitive || type == typeof(string) || type == typeof(DateTime)
+                || type.IsArray && type.GetElementType().IsPrimitive))
+            {
+                throw new SerializationException("not a type of this program: " + typeName);
+            }
+            return type;
+        }
+    }
+
     /// <summary>A list of sequences; the program makes none, Sequence only names it.</summary>
     [Serializable]
     public class SequenceList : CC_CollectionBase

@@ -512,6 +512,7 @@ namespace Practice
                 }
             }
             sampleRun.timeRun = (float)((System.DateTime.Now - dateTimeRun).TotalMinutes);
+            runTimeTimer.Dispose();
 
             if (sampleRun.isInWaitingState)
             {

@@ -101,9 +101,11 @@ namespace Practice
                     catch
                     { 
                     }
+                    return;
                 }
 
                 //所有非SampleRun and Sequence內物件都有以下之述句
+                memberModified = value;
                 if (parent != null)
                 {
                     Type type = parent.GetType();
@@ -122,6 +124,7 @@ namespace Practice
             get { return memberModified_InIndependentFiles; }
             set
             {
+                memberModified_InIndependentFiles = value;
                 if (memberModified_InIndependentFiles == true)
                 {
                     if (parent != null)

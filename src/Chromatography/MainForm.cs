@@ -425,6 +425,7 @@ namespace Practice
 			// The picture is scaled once to the client size at this point, e.g. a 1920x1000 client
 			// gives a 1920x1000 bitmap whatever the file's own size.
 			System.Drawing.Bitmap returnImage2 = new System.Drawing.Bitmap(returnImage, this.ClientSize.Width, this.ClientSize.Height);
+			returnImage.Dispose();
 			this.BackgroundImage = returnImage2;
 		}
 

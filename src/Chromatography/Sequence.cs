@@ -15,7 +15,7 @@ namespace Practice
             set { ownerList = value; }
             get { return ownerList; }
         }
-        public int IndexInList { get { return ((SequenceList)parent).IndexOf(this); } }
+        public int IndexInList { get { return ownerList.IndexOf(this); } }
 
         public SampleList sampleList = null;
         public SequenceForm sequenceForm = null;
@@ -75,13 +75,14 @@ namespace Practice
             {
                 // save self, usedDetectorList, and sampleList
                 string filename = folderToSaveTo + "\\sequence_structure.bin";
-                Stream str = new FileStream(filename, FileMode.Create, FileAccess.Write, FileShare.Read);
-                BinaryFormatter binfor = new BinaryFormatter();
-                base.Serialize(str, binfor);
-                usedDetectorList.Serialize(str, binfor);
-                MemberModified = true;
-                sampleList.Serialize(str, binfor);
-                str.Close();
+                using (Stream str = new FileStream(filename, FileMode.Create, FileAccess.Write, FileShare.Read))
+                {
+                    BinaryFormatter binfor = new BinaryFormatter();
+                    base.Serialize(str, binfor);
+                    usedDetectorList.Serialize(str, binfor);
+                    MemberModified = true;
+                    sampleList.Serialize(str, binfor);
+                }
             }
             else
             {
@@ -185,7 +186,7 @@ namespace Practice
             string tryFileName = fileName;
             try
             {
-                while (File.Exists(tryFileName + ".txt"))
+                while (File.Exists(tryFileName))
                 {
                     tryFileName = tryFileName + "_A";
                 }

@@ -515,6 +515,7 @@ namespace Practice
             this.Text = "Practice";
             this.SizeChanged += new System.EventHandler(this.SequenceForm_SizeChanged);
             this.Load += new System.EventHandler(this.SequenceForm_Load);
+            this.Closing += new System.ComponentModel.CancelEventHandler(this.SequenceForm_Closing);
             ((System.ComponentModel.ISupportInitialize)(this.bm)).EndInit();
             ((System.ComponentModel.ISupportInitialize)(this.repositoryItemProgressBar1)).EndInit();
             ((System.ComponentModel.ISupportInitialize)(this.gridControl_Sequence)).EndInit();
@@ -894,7 +895,7 @@ namespace Practice
 					ch = " Open ";
 				}
 				System.Drawing.Font f = GraphicRelateds.CalculateFontHeightAndWidth(e.Graphics,ch,e.Bounds.Width,e.Bounds.Height);
-				e.Graphics.DrawString(ch, f, new SolidBrush(Color.Blue), e.Bounds);
+				e.Graphics.DrawString(ch, f, Brushes.Blue, e.Bounds);
 				e.Handled = true;
 			}
 			else if(e.Column.FieldName == "SampleRumINF")
@@ -904,7 +905,7 @@ namespace Practice
 				{
 					if(!sampleRun.isInWaitingState)
 					{
-						e.Graphics.FillRectangle(new SolidBrush(Color.Pink),
+						e.Graphics.FillRectangle(Brushes.Pink,
 							new Rectangle(e.Bounds.Left,
 							e.Bounds.Top,
 							e.Bounds.Width,
@@ -920,7 +921,7 @@ namespace Practice
 					}
 					else
 					{
-						e.Graphics.FillRectangle(new SolidBrush(Color.LightBlue),
+						e.Graphics.FillRectangle(Brushes.LightBlue,
 							new Rectangle(e.Bounds.Left,
 							e.Bounds.Top,
 							e.Bounds.Width,
@@ -938,13 +939,13 @@ namespace Practice
 				}
 				else
 				{
-					e.Graphics.FillRectangle(new SolidBrush(Color.White),
+					e.Graphics.FillRectangle(Brushes.White,
 						new Rectangle(e.Bounds.Left,
 						e.Bounds.Top,e.Bounds.Width,e.Bounds.Height));
 					str = "";
 				}
 				System.Drawing.Font f = GraphicRelateds.CalculateFontHeightAndWidth(e.Graphics,sampleRun.SampleRumINF+str,e.Bounds.Width,e.Bounds.Height);
-				e.Graphics.DrawString(sampleRun.SampleRumINF+str,f , new SolidBrush(Color.Black), e.Bounds);
+				e.Graphics.DrawString(sampleRun.SampleRumINF+str,f , Brushes.Black, e.Bounds);
 				e.Handled = true;
 			}
 			else
@@ -1135,6 +1136,7 @@ namespace Practice
 				{
 					MessageBox.Show("Running");
 				}
+				e.Cancel = true;
 				return;
 			}
 			if(curSequence != null && curSequence.MemberModified)
@@ -1154,6 +1156,7 @@ namespace Practice
 				}
 				else if(result == DialogResult.Cancel)
 				{
+					e.Cancel = true;
 					return;
 				}
 			}
@@ -1185,6 +1188,7 @@ namespace Practice
 						System.Windows.Forms.MessageBox.Show("Sequence or Sample is Running ");
 					}
 				}
+				return;
 			}
 			if(curSequence != null)
 			{
@@ -1555,7 +1559,7 @@ namespace Practice
 			this.Update();
 
 			System.IO.Stream myStream = new System.IO.FileStream(fileString,System.IO.FileMode.Open,System.IO.FileAccess.ReadWrite,System.IO.FileShare.Read);
-			BinaryFormatter bFormatter = new BinaryFormatter();
+			BinaryFormatter bFormatter = new BinaryFormatter { Binder = new ProgramTypesBinder() };
 			curSequence = new Sequence(this);
 			progressbarControl_barEditItem.EditValue=30;
 			Update();
@@ -1631,7 +1635,7 @@ namespace Practice
 				{
 					sampleRun.fileName=openFileDialog.FileName;
 					sampleRun.name = openFileDialog.FileName;
-					BinaryFormatter bFormatter = new BinaryFormatter();
+					BinaryFormatter bFormatter = new BinaryFormatter { Binder = new ProgramTypesBinder() };
 					sampleRun.DeSerialize(myStream,bFormatter);
 					myStream.Close();
 					BeginInvoke(openOrCloseSampleRunForm_Delegate,new object[2]{sampleRun,true});
@@ -1995,16 +1999,6 @@ namespace Practice
 
 
 			Sample sample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
-			for
-				(int i = 0; 
-				i < sample.sampleRunList.Count; i++)
-			{
-				SampleRun sampleRun = sample.sampleRunList[i];
-				if(sampleRun.sampleRunForm!=null)
-				{
-					sampleRun.sampleRunForm.Close();
-				}
-			}
 			if((int)mainForm.language == 0)
 			{
 				if(System.Windows.Forms.MessageBox.Show(" 確定要移除樣品？(移除後無法回復)", " 移除確認 ", MessageBoxButtons.YesNo)== System.Windows.Forms.DialogResult.No)
@@ -2017,6 +2011,16 @@ namespace Practice
 				if(System.Windows.Forms.MessageBox.Show("Confirm to delete Sample？","Confirm delete", MessageBoxButtons.YesNo)== System.Windows.Forms.DialogResult.No)
 				{
 					return;
+				}
+			}
+			for
+				(int i = 0; 
+				i < sample.sampleRunList.Count; i++)
+			{
+				SampleRun sampleRun = sample.sampleRunList[i];
+				if(sampleRun.sampleRunForm!=null)
+				{
+					sampleRun.sampleRunForm.Close();
 				}
 			}
 			gridControl_Sequence.DataSource = null;

@@ -313,7 +313,7 @@ namespace Practice
                         string fileAddress =
                             theSequence.FolderToSaveTo + @"\" + SampleName + "_R" + IndexInList_1_Based.ToString() + ".sru";
                         FileStream stream = new FileStream(fileAddress, FileMode.Open, FileAccess.ReadWrite, FileShare.Read);
-                        BinaryFormatter formatter = new BinaryFormatter();
+                        BinaryFormatter formatter = new BinaryFormatter { Binder = new ProgramTypesBinder() };
                         base.DeSerialize(stream, formatter);
                         usedDetectorList.DeSerialize(stream, formatter);
                         detectorDataList.DeSerialize(stream, formatter);
@@ -325,7 +325,7 @@ namespace Practice
                     else
                     {
                         FileStream stream = new FileStream(fileName, FileMode.Open, FileAccess.ReadWrite, FileShare.Read);
-                        BinaryFormatter formatter = new BinaryFormatter();
+                        BinaryFormatter formatter = new BinaryFormatter { Binder = new ProgramTypesBinder() };
                         base.DeSerialize(stream, formatter);
                         usedDetectorList.DeSerialize(stream, formatter);
                         detectorDataList.DeSerialize(stream, formatter);
@@ -524,7 +524,8 @@ namespace Practice
                     // Process empty chromatogram.
                     image = new Bitmap(providedRectangle.Width, providedRectangle.Height);
                     g = Graphics.FromImage(image);
-                    g.DrawRectangle(new Pen(new SolidBrush(Color.Black), 10), 0, 0, providedRectangle.Width, providedRectangle.Height);
+                    using (Pen pen = new Pen(Color.Black, 10)) g.DrawRectangle(pen, 0, 0, providedRectangle.Width, providedRectangle.Height);
+                    g.Dispose();
                     CheckToReleaseFromFile();
                     return image;
                 }
@@ -544,6 +545,7 @@ namespace Practice
                     Screen.PrimaryScreen.Bounds, false);
                 g.Clip = originalRegion;
                 g.Transform = originalMatrix;
+                g.Dispose();
                 CheckToReleaseFromFile();
             }
             return image;

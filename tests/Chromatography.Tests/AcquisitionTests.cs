@@ -92,7 +92,11 @@ public class AcquisitionTests
             {
                 SampleRun first = f.curSampleRunList[0];
                 if (first.detectorDataList.startToRun != null && !first.isInWaitingState && first.detectorDataList[0].detectorPointList.Count > 20)
+                {
+                    f.Close();
+                    Assert.False(f.IsDisposed);
                     Ui.Click(f, "Stop");
+                }
                 return false;
             });
             SequenceForm opened = ui.OpenSequence(form.mainForm, SequenceForm.enum_OpenOrNew.Open);
@@ -101,6 +105,10 @@ public class AcquisitionTests
             run2.CheckToLoadedFormFile();
             Assert.InRange(run1.detectorDataList[0].detectorPointList.GetMaximumTime(), 0.0001f, 0.09f);
             Assert.Equal(0, run2.detectorDataList[0].detectorPointList.Count);
+
+            Ui.Click(form, "Start");
+            Assert.True(Ui.PumpUntil(() => form.curSequence.startToRun == null && !form.deviceIsRunning, 60));
+            Assert.InRange(form.curSampleRunList[0].timeRun, 0.098f, 0.2f);
         });
     }
 

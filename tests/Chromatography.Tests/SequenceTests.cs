@@ -33,12 +33,16 @@ public class SequenceTests
             Assert.Equal(new[] { "S1/1/2", "S1/2/2", "S2/1/2", "S2/2/2" }, Names(form));
             Assert.Equal(new[] { "S1_R1.sru", "S1_R2.sru", "S2_R1.sru", "S2_R2.sru", "sequence_structure.bin" }, Files(ui.Folder));
             Assert.Equal("Ready", Ui.Field<DevExpress.XtraBars.BarStaticItem>(form, "Status_barStaticItem").Caption);
+            Assert.DoesNotMatch("\\*$", form.Text);
             form.Dispose();
 
             SequenceForm opened = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open);
             Assert.Equal(new[] { "S1/1/2", "S1/2/2", "S2/1/2", "S2/2/2" }, Names(opened));
             Assert.All(Enumerable.Range(0, 4), i => Assert.Equal(7f, opened.curSampleRunList[i].RunTime_Sample));
             Assert.All(Enumerable.Range(0, 4), i => Assert.Equal(7f, opened.curSampleRunList[i].runTime));
+            opened.curSampleRunList[0].CheckToLoadedFormFile();
+            opened.curSampleRunList[0].CheckToReleaseFromFile();
+            Assert.DoesNotMatch("\\*$", opened.Text);
         });
     }
 
@@ -53,6 +57,12 @@ public class SequenceTests
             Ui.Click(form, "Start");
             Assert.Equal(main.language == MainForm.enum_Language.English ? " No detector available " : " 無偵檢器 ", ui.Messages.Single());
             Assert.Null(form.curSequence.startToRun);
+            form.deviceIsRunning = true;
+            Ui.Click(form, "Start");
+            Assert.Equal(main.language == MainForm.enum_Language.English ? "Sequence or Sample is Running " : "已有序列或樣品已啟動", ui.Messages.Last());
+            Assert.Equal(2, ui.Messages.Count);
+            Assert.Null(form.curSequence.startToRun);
+            form.deviceIsRunning = false;
             form.bandedGridView_Sequence.FocusedRowHandle = 0;
             Ui.Click(form, "Delete_SampleRun");
             Assert.Equal(new[] { "S1/1/2", "S1/2/2" }, Names(form));
@@ -104,6 +114,15 @@ public class SequenceTests
             Assert.DoesNotContain("S1_R1.sru", Files(ui.Folder));
             Assert.True(edit(0, 1, "12"));
             Assert.Equal(12f, form.curSequence.sampleList[0].RunTime);
+            File.WriteAllText("Standard", "kept");
+            Assert.True(edit(0, 0, "Standard"));
+            Assert.Equal("kept", File.ReadAllText("Standard"));
+            File.Delete("Standard");
+            Assert.EndsWith("*", form.Text);
+            ui.MessageAnswer = DialogResult.Cancel;
+            form.Close();
+            Assert.False(form.IsDisposed);
+            ui.MessageAnswer = DialogResult.Yes;
             Ui.Click(form, "Save");
             Assert.Equal(12f, ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open).curSequence.sampleList[0].RunTime);
         });
