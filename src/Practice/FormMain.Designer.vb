@@ -356,7 +356,7 @@ Partial Class FormMain
         'ContextMenuStripDataGridView2
         '
         Me.ContextMenuStripDataGridView2.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1})
-        Me.ContextMenuStripDataGridView2.Name = "ContextMenuStripDataGridView3"
+        Me.ContextMenuStripDataGridView2.Name = "ContextMenuStripDataGridView2"
         resources.ApplyResources(Me.ContextMenuStripDataGridView2, "ContextMenuStripDataGridView2")
         '
         'ToolStripMenuItem1

@@ -116,6 +116,8 @@ Public Class FormMain
 
         FormSplash.LabelStat.Text = "save data..."
 
+        NoiseDataSave()
+
         License.PostPGStatus("PG", "END", LapData.GetCntDriver, LapData.GetCntRun, LapData.GetCntLap, LapData.GetParam("UserName"), LapData.GetParam("LicensePlan"), LapData.GetParam("ExpireDate"))
 
         License.SetLastUse()
@@ -621,7 +623,7 @@ Public Class FormMain
                 MessageBox.Show(My.Resources.MainString10, "info", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return False
             End If
-            If Indata.Substring(0, 1) = "@" Then
+            If Indata.Substring(1, 1) = "@" Then
                 ClosePort()
                 MessageBox.Show("error")
                 Return False
@@ -642,7 +644,7 @@ Public Class FormMain
                 MessageBox.Show(My.Resources.MainString10, "info", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return False
             End If
-            If Indata.Substring(0, 1) = "@" Then
+            If Indata.Substring(1, 1) = "@" Then
                 ClosePort()
                 MessageBox.Show("error")
                 Return False
@@ -1034,10 +1036,10 @@ Public Class FormMain
             DataGridView1.Columns(7).Visible = False
 
             Dim SelectedFlg As Boolean = False
-            For i = 0 To DataGridView1.Rows.Count - 1
-                If DataGridView1.Rows(i).Cells("TPNum").Value = selectPos Then
+            For row As Integer = 0 To DataGridView1.Rows.Count - 1
+                If DataGridView1.Rows(row).Cells("TPNum").Value = selectPos Then
                     DataGridView1.ClearSelection()
-                    DataGridView1.Rows(i).Selected = True
+                    DataGridView1.Rows(row).Selected = True
                     SelectedFlg = True
                 End If
             Next

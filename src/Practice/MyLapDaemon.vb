@@ -35,7 +35,7 @@ Public Class MyLapDaemon
 
         ' Values are not URL-encoded, so they must stay free of & and =. A lap time of 65.4321 is
         ' sent as 65.432.
-        Dim mPutString As String = "key=" & authKey & "&sId=" & mSID & "&tpNum=" & pTPNum.ToString & "&lap=" & pLap.ToString & "&lapTime=" & pLapTime.ToString("0.000") & "&sessionId=" & pSessionID.ToString
+        Dim mPutString As String = "key=" & authKey & "&sId=" & mSID & "&tpNum=" & pTPNum.ToString & "&lap=" & pLap.ToString & "&lapTime=" & pLapTime.ToString("0.000", Globalization.CultureInfo.InvariantCulture) & "&sessionId=" & pSessionID.ToString
 
         Dim putClient As New WebClient()
         Dim putByte As Byte()

@@ -430,6 +430,9 @@ Module SQLiteModule
             End If
             Lap.lastPassTime = pPassTime
             Lap.sessionTime = pPassTime - Lap.sessionStartTime
+            If Lap.sessionTime < 0 Then
+                Lap.sessionTime = Lap.sessionTime + (86400 * 1000)
+            End If
 
             WriteSessionD(pTPnum, Lap.sessionID, pPassRecTime, pPassTime, pHit, pCount, Lap.lapTime, Lap.lap, Lap.sessionTime, ErrFlg)
 
@@ -491,6 +494,7 @@ Module SQLiteModule
                     tHideData = True
                 End If
             End If
+            Command.Dispose()
             CloseDB()
             ' A driver's passes are hidden only when the driver is marked hidden and secret mode
             ' is on. Hidden passes get no display, sound or marquee.
@@ -498,7 +502,7 @@ Module SQLiteModule
 
             FormMain.PrintPassing(tClass, tpNum, pLapTime)
             If My.Settings.timeRead Then
-                TimeSound.SetSoundQ(pLapTime.ToString("0.000"))
+                TimeSound.SetSoundQ(pLapTime.ToString("0.000", Globalization.CultureInfo.InvariantCulture))
             Else
                 TimeSound.PlayPassSound()
             End If
@@ -706,7 +710,7 @@ Module SQLiteModule
             If e.Cancelled Then
 
             ElseIf e.Error IsNot Nothing Then
-
+                My.Computer.FileSystem.WriteAllText("Exception.log", "CLapData_BWSendMail " & e.Error.Message & vbCrLf, True, System.Text.Encoding.ASCII)
             End If
             SendTimer.Start()
         End Sub
@@ -727,8 +731,13 @@ Module SQLiteModule
                 For loopCounter = 0 To tQcount - 1
                     ' The head of the queue is removed whether or not SendMail succeeds, so a
                     ' report that fails to send is not tried again.
-                    Me.SendMail(CInt(MaiList(0)))
-                    MaiList.RemoveAt(0)
+                    Try
+                        Me.SendMail(CInt(MaiList(0)))
+                    Finally
+                        SyncLock MaiList
+                            MaiList.RemoveAt(0)
+                        End SyncLock
+                    End Try
                 Next
                 processTimeInMs = tQcount
                 Exit While
@@ -767,13 +776,13 @@ Module SQLiteModule
             ' A session whose driver has no mail address returns False without contacting the
             ' server.
             If Not (tTo = "") Then
-                Dim tData As String = "to=" & tTo _
-                                           & "&from=" & tFrom _
-                                           & "&key=" & tKey _
-                                           & "&mail_subject=" & tMailSubject _
-                                           & "&cult=" & tCult _
-                                           & "&mail_text=" & tMailTextHeader _
-                                           & tMailTextBody
+                Dim tData As String = "to=" & System.Net.WebUtility.UrlEncode(tTo) _
+                                           & "&from=" & System.Net.WebUtility.UrlEncode(tFrom) _
+                                           & "&key=" & System.Net.WebUtility.UrlEncode(tKey) _
+                                           & "&mail_subject=" & System.Net.WebUtility.UrlEncode(tMailSubject) _
+                                           & "&cult=" & System.Net.WebUtility.UrlEncode(tCult) _
+                                           & "&mail_text=" & System.Net.WebUtility.UrlEncode(tMailTextHeader _
+                                           & tMailTextBody)
                 Dim tWebClient As New System.Net.WebClient()
                 tWebClient.Encoding = tEncoding
                 tWebClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
@@ -829,7 +838,9 @@ Module SQLiteModule
         Private Sub SetMailQ(ByVal pSessionID As Integer)
 
             If My.Settings.lapMail Then
-                MaiList.Add(pSessionID)
+                SyncLock MaiList
+                    MaiList.Add(pSessionID)
+                End SyncLock
             End If
         End Sub
         Private Function GetMailTo(ByVal pSessionID As Integer) As String
@@ -1176,6 +1187,7 @@ Module SQLiteModule
                 _HideData = 0
                 noRecord = True
             End If
+            Command.Dispose()
             CloseDB()
 
         End Sub
@@ -1480,6 +1492,7 @@ Module SQLiteModule
                     bestLap = 0
                     bestLapAt = 0
                 End If
+                DataReader.Close()
                 Command = Connection.CreateCommand()
                 Command.CommandText = "update session_h set laps = " & Laps.ToString _
                                       & ", best_lap = " & bestLap.ToString _

@@ -34,10 +34,12 @@ Module Sound
         Public Sub SetSoundQ(pSoundString As String)
             ' Adds only while the count is 5 or less, so the queue holds at most 6 entries and
             ' later times are dropped.
-            If SoundList.Count > 5 Then
-            Else
-                SoundList.Add(pSoundString)
-            End If
+            SyncLock SoundList
+                If SoundList.Count > 5 Then
+                Else
+                    SoundList.Add(pSoundString)
+                End If
+            End SyncLock
         End Sub
         Public Sub PlayPassSound()
             Dim filePas As String = "wave/pass.wav"
@@ -136,7 +138,7 @@ Module Sound
                     Dim wholeSize As Integer = CInt(ms.Length)
                     bw.Seek(4, SeekOrigin.Begin)
 
-                    bw.Write(wholeSize)
+                    bw.Write(wholeSize - 8)
 
                     ' The data chunk size becomes the sum of both clips so the player plays both.
                     Dim iDataSizeNew As Integer = DataSize + DataSize2
@@ -210,8 +212,14 @@ Module Sound
                 ' for the next tick.
                 Dim listCount As Integer = SoundList.Count
                 For i As Integer = 0 To listCount - 1
-                    PlaySound(SoundList(0))
-                    SoundList.RemoveAt(0)
+                    ' The entry is removed even when its clips cannot be played.
+                    Try
+                        PlaySound(SoundList(0))
+                    Finally
+                        SyncLock SoundList
+                            SoundList.RemoveAt(0)
+                        End SyncLock
+                    End Try
                 Next
                 iCount = listCount
                 Exit While

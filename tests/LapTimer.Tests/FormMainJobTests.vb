@@ -133,7 +133,7 @@ Public Class FormMainJobTests
 
     <Fact>
     Public Sub ClosingAsksForThePasswordAndClosesOpenSessionsThenConfigDeletesAllData()
-        Dim decoder As Process = StartDecoder("P 3401 36000.000 40 3" & vbLf & "P 3401 36020.000 41 4", "4321", 20)
+        Dim decoder As Process = StartDecoder("P 3401 36000.000 40 3" & vbLf & "N 27" & vbLf & "P 3401 36020.000 41 4", "4321", 20)
         My.MySettings.Default.shutdownPasswd = True
         Try
             OnUiThread(
@@ -141,7 +141,7 @@ Public Class FormMainJobTests
                     Using answerer As New DialogAnswerer
                         Dim form As FormMain = My.MyProject.Forms.FormMain
                         form.Show()
-                        Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_h where tp_no = 3401 and run_flg = 1")) = 1, 20))
+                        Assert.True(PumpUntil(Function() CLng(Scalar("select count(*) from session_h where tp_no = 3401 and run_flg = 1")) = 1 AndAlso form.TextBoxNoise.Text.StartsWith("Last:27"), 20))
                         answerer.Password = "wrong"
                         form.Close()
                         Assert.False(form.IsDisposed)
@@ -150,6 +150,7 @@ Public Class FormMainJobTests
                         form.Close()
                         Assert.True(form.IsDisposed)
                         Assert.Equal(0L, Scalar("select count(*) from session_h where run_flg = 1"))
+                        Assert.Equal(1, Query("select * from noise_data where max = 27", "noise.db").Rows.Count)
 
                         Register("3402", "C", "Cy")
                         Dim backups As Integer = Directory.GetFiles(".", "lap*-*.db").Length

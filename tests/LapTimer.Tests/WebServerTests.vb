@@ -24,7 +24,7 @@ Public Class WebServerTests
         lapData.CheckDB()
         Dim driver As New TPInfo
         driver.getTPinfo("4001")
-        driver.DriverName = "Dave"
+        driver.DriverName = "Dave & Son"
         driver.ClassName = "Pro"
         driver.MailAddress = "dave@example.org"
         driver.saveTPInfo()
@@ -42,12 +42,68 @@ Public Class WebServerTests
         End Try
         Dim mail As String = File.ReadAllText(Directory.GetFiles(Path.Combine(mFolder, "mail")).Single())
         Assert.Contains("To: dave@example.org", mail)
-        Assert.Contains("Driver: Dave", mail)
+        Assert.Contains("Driver: Dave & Son", mail)
         Assert.Contains("Best Lap: 18.000 (2)", mail)
         Assert.Contains("Ave Lap: 20.000", mail)
         Assert.Contains("3min: 10L 3:20.0", mail)
         Assert.Contains("LAP 002  00:38.000  18.000  -- BL --", mail)
         Assert.Contains("LAP 003  01:00.000  22.000", mail)
+    End Sub
+
+    <Fact>
+    Public Sub AClosedSessionIsMailedFromTheQueueAfterAReportThatCannotBeMade()
+        Dim lapData As New CLapData
+        lapData.CheckDB()
+        Dim driver As New TPInfo
+        driver.getTPinfo("4003")
+        driver.MailAddress = "erin@example.org"
+        driver.saveTPInfo()
+        ' A session of another driver first, so that the next session id after Delete All is not the queued one.
+        lapData.SetPassData("2026-12-15 16:59:00", 4005, 61940000, 10, 20)
+        lapData.ChkTimeOutForce()
+        My.MySettings.Default.lapMail = True
+        Try
+            ' The open session is queued when Delete All closes it, then deleted with the rest.
+            lapData.SetPassData("2026-12-15 17:00:00", 4003, 62000000, 10, 20)
+            lapData.DeleteAllLapData()
+            lapData.SetPassData("2026-12-15 17:10:00", 4003, 62600000, 10, 20)
+            lapData.SetPassData("2026-12-15 17:10:20", 4003, 62620000, 10, 20)
+            lapData.ChkTimeOutForce()
+            ' Two runs of the mail worker's drain, as two ticks of its timer start them.
+            Dim drain As Reflection.MethodInfo = GetType(CLapData).GetMethod("TimeConsumingOperation", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim worker As New ComponentModel.BackgroundWorker
+            Assert.Throws(Of Reflection.TargetInvocationException)(Function() drain.Invoke(lapData, {worker, 0}))
+            Assert.Equal(1, drain.Invoke(lapData, {worker, 0}))
+        Finally
+            My.MySettings.Default.lapMail = False
+        End Try
+        Assert.Contains("To: erin@example.org", File.ReadAllText(Directory.GetFiles(Path.Combine(mFolder, "mail")).Single()))
+    End Sub
+
+    <Fact>
+    Public Sub LapUploadPostsPassesAndSessionsAndLapTimesWithAPoint()
+        Dim lapData As New CLapData
+        My.MySettings.Default.enableLapD = True
+        Try
+            lapData.SetPassData("2026-12-15 17:20:00", 4004, 63000000, 10, 20)
+            lapData.SetPassData("2026-12-15 17:20:21", 4004, 63021500, 10, 20)
+            lapData.ChkTimeOutForce()
+        Finally
+            My.MySettings.Default.enableLapD = False
+        End Try
+        Dim posts As String = Path.Combine(mFolder, "posts")
+        Assert.True(PumpUntil(Function() File.Exists(Path.Combine(posts, "reciveH.log")) AndAlso File.ReadAllLines(Path.Combine(posts, "reciveD.log")).Length = 2, 10))
+        Assert.Contains("tpNum=4004" & vbTab & "passTime=63021500" & vbTab & "sessionTime=21500" & vbTab & "lap=1" & vbTab & "lapTime=21500", File.ReadAllText(Path.Combine(posts, "reciveD.log")))
+        Assert.Contains("laps=1" & vbTab & "bestLap=21500", File.ReadAllText(Path.Combine(posts, "reciveH.log")))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Call New MyLapDaemon().PutLapData(1, 21.5, 4004, 1)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.True(PumpUntil(Function() File.Exists(Path.Combine(posts, "recive.log")), 10))
+        Assert.Contains("lapTime=21.500" & vbTab, File.ReadAllText(Path.Combine(posts, "recive.log")))
     End Sub
 
     <Fact>
