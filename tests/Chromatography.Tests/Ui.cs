@@ -22,6 +22,7 @@ public class Ui
     public DialogResult MessageAnswer = DialogResult.Yes;
     public readonly List<string> Messages = new List<string>();
     private System.Windows.Forms.Timer answerer;
+    private readonly List<Form> answered = new List<Form>();
 
     public static void Run(Action<Ui> body)
     {
@@ -67,6 +68,9 @@ public class Ui
             }
             else if (type.EndsWith("MessageBoxForm"))
             {
+                // A message box shown by another thread closes on that thread's next turn: answer it once.
+                if (answered.Contains(form)) continue;
+                answered.Add(form);
                 Messages.Add((string)form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form));
                 var buttons = (MessageBoxButtons)form.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
                 form.DialogResult = buttons == MessageBoxButtons.OK ? DialogResult.OK : MessageAnswer;
