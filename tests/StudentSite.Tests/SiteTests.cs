@@ -36,13 +36,20 @@ public sealed class Site : IDisposable
             Thread.Sleep(500);
         }
         Shell("-c", "'sqlite3 \"" + Database + "\" \"insert into AdmLogin(UserNameA, PasswordA) values (\\\"tester\\\", \\\"s3cret\\\")\"'");
-        if (LogIn(Client, "s3cret") != "/Home/admHome") throw new Exception("the site did not start");
+        if (LogIn(Client, "s3cret") != "/Home/admHome") throw new Exception("the admin login failed");
     }
 
     public static string LogIn(HttpClient client, string password)
     {
-        var content = new FormUrlEncodedContent(new[] { new System.Collections.Generic.KeyValuePair<string, string>("userName", "tester"), new System.Collections.Generic.KeyValuePair<string, string>("password", password) });
-        return Target(client.PostAsync("/Home/adminLogin1", content).Result);
+        return Target(client.PostAsync("/Home/adminLogin1", Form("userName", "tester", "password", password)).Result);
+    }
+
+    /// <summary>A form body of name, value, name, value, …</summary>
+    public static FormUrlEncodedContent Form(params string[] fields)
+    {
+        var pairs = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<string, string>>();
+        for (int i = 0; i < fields.Length; i += 2) pairs.Add(new System.Collections.Generic.KeyValuePair<string, string>(fields[i], fields[i + 1]));
+        return new FormUrlEncodedContent(pairs);
     }
 
     public static string Target(HttpResponseMessage redirect) => new Uri(new Uri("http://127.0.0.1"), redirect.Headers.Location).AbsolutePath;
@@ -70,9 +77,9 @@ public class SiteTests : IClassFixture<Site>
 
     private HttpResponseMessage Post(string path, params string[] fields)
     {
-        var pairs = new System.Collections.Generic.List<System.Collections.Generic.KeyValuePair<string, string>> { new System.Collections.Generic.KeyValuePair<string, string>("__RequestVerificationToken", token) };
-        for (int i = 0; i < fields.Length; i += 2) pairs.Add(new System.Collections.Generic.KeyValuePair<string, string>(fields[i], fields[i + 1]));
-        return client.PostAsync(path, new FormUrlEncodedContent(pairs)).Result;
+        var withToken = new System.Collections.Generic.List<string> { "__RequestVerificationToken", token };
+        withToken.AddRange(fields);
+        return client.PostAsync(path, Site.Form(withToken.ToArray())).Result;
     }
 
     private string token = "";
