@@ -232,14 +232,14 @@ namespace Practice
         {
             int idx = IndexOf(detectorData);
             if (idx >= 0 && idx + 1 < Count)
-                return (DetectorData)this[idx + 1];
+                return this[idx + 1];
             return null;
         }
         public DetectorData PreviousDetectorData(DetectorData detectorData)
         {
             int idx = IndexOf(detectorData);
             if (idx - 1 >= 0)
-                return (DetectorData)this[idx - 1];
+                return this[idx - 1];
             return null;
         }
         #endregion
@@ -279,7 +279,7 @@ namespace Practice
                 mainForm = (MainForm)Get_ParentObject("MainForm");
             }
 
-            Device device = (Device)mainForm.deviceList[this[0].pCInterfacePos];
+            Device device = mainForm.deviceList[this[0].pCInterfacePos];
             int value=-1;
             value = device.GetDI(this[0].deviceChannel);
             value = device.GetDI(this[0].deviceChannel);
@@ -319,7 +319,7 @@ namespace Practice
                 mainForm = (MainForm)Get_ParentObject("MainForm");
             }
 
-            bool deiceQuantityChanged =false;
+            bool deviceQuantityChanged =false;
             tobeExclusivelyUsed.WaitOne();
             for (int i = 0; i < this.Count; i++)
             {
@@ -328,24 +328,24 @@ namespace Practice
                 {
                     thisDetectorData.pCInterfacePos = 0;
                     thisDetectorData.deviceChannel = 0;
-                    deiceQuantityChanged = true;
+                    deviceQuantityChanged = true;
                     continue;                    
                 }
                 Device device = mainForm.deviceList[thisDetectorData.pCInterfacePos];
                 if (thisDetectorData.deviceChannel >= device.availableChannels)
                 {
                     thisDetectorData.deviceChannel = 0;
-                    deiceQuantityChanged = true;
+                    deviceQuantityChanged = true;
                 }
             }
             tobeExclusivelyUsed.ReleaseMutex();
-            if (deiceQuantityChanged && thisSampleRun.sampleRunForm != null)
+            if (deviceQuantityChanged && thisSampleRun.sampleRunForm != null)
             {
                 thisSampleRun.sampleRunForm.BeginInvoke (thisSampleRun.sampleRunForm.update_Contents_Delegate);
 
             }
             thisSampleRun.CheckToReleaseFromFile();
-            return deiceQuantityChanged;
+            return deviceQuantityChanged;
         }
         public void StartToRun()
         {
@@ -423,7 +423,7 @@ namespace Practice
             sampleRunForm.BeginInvoke(sampleRunForm.status_barStaticItemCaptionChange_Delegate , new object[] { "等待啟動訊號" });
             
             
-            Device device = (Device)mainForm.deviceList[this[0].pCInterfacePos];
+            Device device = mainForm.deviceList[this[0].pCInterfacePos];
             int detectorPointListStartIdx = 0;
             while (this.isNotAskedToStop.WaitOne(0, true))//以DI判斷,實際開始去人探測(detectorPointList.Count!=0)
             {
@@ -471,7 +471,7 @@ namespace Practice
                     for (ii = 0; ii < this.Count; ii++)
                     {
                         DetectorData detectorData = this[ii];
-                        Device eitherAvailableDevice_Here = (Device)mainForm.deviceList[detectorData.pCInterfacePos];
+                        Device eitherAvailableDevice_Here = mainForm.deviceList[detectorData.pCInterfacePos];
                         
                         #region Get AD
                         if (eitherAvailableDevice_Here.deviceType == Device.enum_DeviceType.MP9401)

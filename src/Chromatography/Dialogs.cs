@@ -32,7 +32,7 @@ namespace Practice
             runTime.Value = 30;
             ok = DialogLayout.NewButton("OK", DialogResult.OK);
             cancel = DialogLayout.NewButton("Cancel", DialogResult.Cancel);
-            if ((int)sequenceForm.mainForm.language == 0)
+            if (sequenceForm.mainForm.language == MainForm.enum_Language.Chinese_Traditional)
             {
                 Text = "新增樣品序列";
                 DialogLayout.Build(this, ok, cancel, "樣品數", samples, "每個樣品的測試數", runs, "進行時間 (分)", runTime);
@@ -80,7 +80,7 @@ namespace Practice
             position.Value = detector.pCInterfacePos;
             channel.Value = detector.channelIndexIn_Device;
             autoPeaks.Checked = detector.auto_DoPeakIdentification;
-            if ((int)sequenceForm.mainForm.language == 0)
+            if (sequenceForm.mainForm.language == MainForm.enum_Language.Chinese_Traditional)
             {
                 Text = "樣品序列組態";
                 DialogLayout.Build(this, ok, cancel, "介面位置", position, "通道", channel, "自動辨識偵檢峰", autoPeaks);

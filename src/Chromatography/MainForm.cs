@@ -330,7 +330,7 @@ namespace Practice
 				// Only MP9401 cards get a device object; any other type stays out of deviceList.
 				if(type == Device.enum_DeviceType.MP9401)
 				{
-					MP9401 mP9401 = new MP9401(deviceList, (Used_Device)(used_DeviceList[i]));
+					MP9401 mP9401 = new MP9401(deviceList, used_DeviceList[i]);
 					mP9401.Name = "MP9401_0";
 					deviceList.Add(mP9401);
 				}

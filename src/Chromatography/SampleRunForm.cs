@@ -198,7 +198,7 @@ namespace Practice
             listView.FullRowSelect = true;
             string[] titles;
             SequenceForm sequenceForm = (SequenceForm)detectorData.Get_ParentObject("SequenceForm");
-            if (sequenceForm != null && (int)sequenceForm.mainForm.language == 0)
+            if (sequenceForm != null && sequenceForm.mainForm.language == MainForm.enum_Language.Chinese_Traditional)
             {
                 titles = new string[] { "偵檢峰", "滯留時間 (分)", "高度 (V)", "面積 (V·分)", "起點 (分)", "終點 (分)" };
             }

@@ -581,7 +581,7 @@ namespace Practice
 			DO_Load_gridControl_Sequence();
 			openOrCloseSampleRunForm_Delegate = new OpenOrCloseSampleRunForm_Delegate(this.OpenOrCloseSampleRunForm);
 			gridControl_Sequence_InvalidateRow_Delegate = new GridControl_Sequence_InvalidateRow_Delegate(this.GridControl_Sequence_InvalidateRow);
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -614,7 +614,7 @@ namespace Practice
 
 		public void Update_Language()
 		{
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				File_barSubItem.Caption = "檔案";
 				OpenFile.Caption = "開啟";
@@ -665,7 +665,7 @@ namespace Practice
 		}
 
 
-		public float Fatio_AllColumn
+		public float Ratio_AllColumn
 		{
 			get
 			{
@@ -705,7 +705,7 @@ namespace Practice
 			gridBand1.Fixed = DevExpress.XtraGrid.Columns.FixedStyle.Left;
 			gridBand1.MinWidth=0;
 			gridBand1.Width=0;
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				gridBand1.Caption = "一般";
 			}
@@ -725,7 +725,7 @@ namespace Practice
 			bandedGridColumn.VisibleIndex = column_Count_Visible;
 			bandedGridColumn.MinWidth=10;
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				bandedGridColumn.Caption = "樣品名稱";
 			}
@@ -735,7 +735,7 @@ namespace Practice
 			}
 
 			gridBand1.Columns.Add(bandedGridColumn);
-			bandedGridColumn.Width=(int)(((gridControl_Sequence.Size.Width*ratio_SampleName)) * Fatio_AllColumn);
+			bandedGridColumn.Width=(int)(((gridControl_Sequence.Size.Width*ratio_SampleName)) * Ratio_AllColumn);
 			gridBand1.MinWidth=gridBand1.MinWidth+bandedGridColumn.Width;
 
 			bandedGridColumn = new DevExpress.XtraGrid.Views.
@@ -744,7 +744,7 @@ namespace Practice
 			bandedGridColumn.VisibleIndex = column_Count_Visible;
 			bandedGridColumn.MinWidth=10;
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				bandedGridColumn.Caption = "進行時間";
 			}
@@ -754,7 +754,7 @@ namespace Practice
 			}
 
 			gridBand1.Columns.Add(bandedGridColumn);
-            bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_RunTime_Sample * Fatio_AllColumn);
+            bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_RunTime_Sample * Ratio_AllColumn);
 			gridBand1.MinWidth=gridBand1.MinWidth+bandedGridColumn.Width;
 
 			bandedGridColumn = new DevExpress.XtraGrid.Views.
@@ -763,7 +763,7 @@ namespace Practice
 			bandedGridColumn.VisibleIndex = column_Count_Visible;
 			bandedGridColumn.MinWidth=10;
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				bandedGridColumn.Caption = "樣品測試資訊";
 			}
@@ -774,7 +774,7 @@ namespace Practice
 
 			bandedGridColumn.Options |= DevExpress.XtraGrid.Columns.ColumnOptions.FixedWidth;
 			gridBand1.Columns.Add(bandedGridColumn);
-			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_SampleRumINF* Fatio_AllColumn);
+			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_SampleRumINF* Ratio_AllColumn);
 			gridBand1.MinWidth=gridBand1.MinWidth+bandedGridColumn.Width;
 
 
@@ -784,7 +784,7 @@ namespace Practice
 			bandedGridColumn.VisibleIndex = column_Count_Visible;
 			bandedGridColumn.MinWidth=10;
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				bandedGridColumn.Caption = "縮圖";
 			}
@@ -795,7 +795,7 @@ namespace Practice
 
 			bandedGridColumn.Options |= DevExpress.XtraGrid.Columns.ColumnOptions.FixedWidth;
 			gridBand1.Columns.Add(bandedGridColumn);
-			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_SampleRum_Image* Fatio_AllColumn);
+			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_SampleRum_Image* Ratio_AllColumn);
 			gridBand1.MinWidth=gridBand1.MinWidth+bandedGridColumn.Width;
 
 
@@ -805,7 +805,7 @@ namespace Practice
 			bandedGridColumn.VisibleIndex = column_Count_Visible;
 			bandedGridColumn.MinWidth=10;
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				bandedGridColumn.Caption = "開啟";
 			}
@@ -816,7 +816,7 @@ namespace Practice
 			bandedGridColumn.Options |= DevExpress.XtraGrid.Columns.ColumnOptions.FixedWidth;
 			
 			gridBand1.Columns.Add(bandedGridColumn);
-			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_OpenSampleRun * Fatio_AllColumn);
+			bandedGridColumn.Width=(int)(gridControl_Sequence.Size.Width*ratio_OpenSampleRun * Ratio_AllColumn);
 			gridBand1.MinWidth=gridBand1.MinWidth+bandedGridColumn.Width;
 
 			gridBand1.Width=gridBand1.MinWidth;
@@ -886,7 +886,7 @@ namespace Practice
 			else if(e.Column.FieldName == "OpenSampleRun")
 			{
 				string ch = "";
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					ch = " 開啟 ";
 				}
@@ -910,7 +910,7 @@ namespace Practice
 							e.Bounds.Top,
 							e.Bounds.Width,
 							e.Bounds.Height));
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							str = "進行中";
 						}
@@ -926,7 +926,7 @@ namespace Practice
 							e.Bounds.Top,
 							e.Bounds.Width,
 							e.Bounds.Height));
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							str = "等待中";
 						}
@@ -973,7 +973,7 @@ namespace Practice
 					Int32 ttt = System.Convert.ToInt32(e.Value);
 					if(ttt<0 || ttt>200)
 					{
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							e.ErrorText = "值過小( < 0 )或過大( > 200)";
 						}
@@ -986,7 +986,7 @@ namespace Practice
 				}
 				catch
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						e.ErrorText = "無效的參數";
 					}
@@ -1003,7 +1003,7 @@ namespace Practice
 				{
 					curSequence.Serialize();
 				}
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					if(MessageBox.Show("確定要改名？","更名確認",
 						MessageBoxButtons.YesNo) == DialogResult.No)
@@ -1026,7 +1026,7 @@ namespace Practice
 					Sample sample = curSequence.sampleList[i];
 					if(str == sample.Name)
 					{
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							e.ErrorText = " 已有相同之名稱 ";
 						}
@@ -1039,7 +1039,7 @@ namespace Practice
 				}
 				if(Sequence.ValidFileName(str)==false)
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						e.ErrorText = "無效的檔案名稱";
 					}
@@ -1060,19 +1060,19 @@ namespace Practice
 					for(int i = 0 ; i < sample.sampleRunList.Count; i++)
 					{
 						SampleRun sampleRun = sample.sampleRunList[i];
-						string beforedfileString = 
+						string beforeFileString = 
 							curSequence.FolderToSaveTo+"\\"+
 							sample.sampleRunList[i].fileName;
-						string afterrfileString=curSequence.FolderToSaveTo+"\\"+
+						string afterFileString=curSequence.FolderToSaveTo+"\\"+
 							str 
 							+"_R" 
 							+(i+1).ToString() 
 							+".sru";
-						System.IO.File.Copy(beforedfileString , 
-							afterrfileString , 
+						System.IO.File.Copy(beforeFileString , 
+							afterFileString , 
 							true);
 						System.IO.File.Delete(
-							beforedfileString);
+							beforeFileString);
 
 						sampleRun.fileName = 
 							str 
@@ -1128,7 +1128,7 @@ namespace Practice
 			if(curSequence != null && curSequence.startToRun!=null)
 			{
 
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					MessageBox.Show("尚有序列或樣品測試進行中");
 				}
@@ -1142,7 +1142,7 @@ namespace Practice
 			if(curSequence != null && curSequence.MemberModified)
 			{
 				DialogResult result = new DialogResult();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					result = MessageBox.Show("檔案已有變更,請問是否儲存？","Practice",MessageBoxButtons.YesNoCancel);
 				}
@@ -1168,7 +1168,7 @@ namespace Practice
 			{
 				if(curSequence.startToRun != null)
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						System.Windows.Forms.MessageBox.Show(" 已啟動 ");
 					}
@@ -1179,7 +1179,7 @@ namespace Practice
 				}
 				else
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						System.Windows.Forms.MessageBox.Show("已有序列或樣品已啟動");
 					}
@@ -1194,7 +1194,7 @@ namespace Practice
 			{
 				if(mainForm.deviceList.IsAllDeviceValid()==false)
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						System.Windows.Forms.MessageBox.Show(" 無偵檢器 ");
 					}
@@ -1209,7 +1209,7 @@ namespace Practice
 					curSequence.startToRun=new System.Threading.Thread(new System.Threading.ThreadStart(curSequence.StartToRun));
 					curSequence.startToRun.Start();
 					deviceIsRunning = true;
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						this.Status_barStaticItem.Caption = "序列進行中";
 					}
@@ -1221,7 +1221,7 @@ namespace Practice
 				}
 				else
 				{
-					if((int)mainForm.language == 0)
+					if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 					{
 						this.Status_barStaticItem.Caption = "進行中";
 					}
@@ -1238,7 +1238,7 @@ namespace Practice
 			if(curSequence!=null && curSequence.startToRun!=null)
 			{
 				curSequence.StopToRun();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					this.Status_barStaticItem.Caption = "準備";
 				}
@@ -1258,7 +1258,7 @@ namespace Practice
 				this.askedToBeDisposed=true;
 				return false;
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "建構中.....";
 			}
@@ -1316,7 +1316,7 @@ namespace Practice
 			gridControl_Sequence.RefreshDataSource();
 			this.Text = mainForm.textBase +" - "+selectFolderString;
 			ongralText = this.Text;
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -1335,7 +1335,7 @@ namespace Practice
 			if(str == "New")
 			{
 				FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					folderBrowserDialog.Description = " 請新增一個資料夾,新增後,選擇該資料夾,以儲存新樣品序列的全部檔案 ";
 				}
@@ -1348,7 +1348,7 @@ namespace Practice
 				{
 					if(System.IO.File.Exists(folderBrowserDialog.SelectedPath+"\\sequence_structure.bin"))
 					{
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							System.Windows.Forms.MessageBox.Show(this,"檔案已存在, 請新增資料夾" ,"檔案已存在");
 						}
@@ -1368,7 +1368,7 @@ namespace Practice
 			else if(str == "Open")
 			{
 				FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					folderBrowserDialog.Description = " 請選擇一個樣品序列資料夾 ";
 				}
@@ -1381,7 +1381,7 @@ namespace Practice
 				{
 					if(!System.IO.File.Exists(folderBrowserDialog.SelectedPath+"\\sequence_structure.bin"))
 					{
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							System.Windows.Forms.MessageBox.Show(this,"檔案不存在或已毀損" ,"錯誤");
 						}
@@ -1401,7 +1401,7 @@ namespace Practice
 			else if(str == "SaveAs")
 			{
 				FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					folderBrowserDialog.Description = " 請新增一個資料夾,新增後,選擇該資料夾,以儲存新樣品序列的全部檔案 ";
 				}
@@ -1414,7 +1414,7 @@ namespace Practice
 				{
 					if(System.IO.File.Exists(folderBrowserDialog.SelectedPath+"\\sequence_structure.bin"))
 					{
-						if((int)mainForm.language == 0)
+						if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 						{
 							System.Windows.Forms.MessageBox.Show(this,"檔案已存在, 請新增資料夾" ,"檔案已存在");
 						}
@@ -1499,7 +1499,7 @@ namespace Practice
 
 			if(saveFileDlg.ShowDialog()==DialogResult.OK)
 			{
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					this.Status_barStaticItem.Caption = "建構中.....";
 				}
@@ -1522,7 +1522,7 @@ namespace Practice
 					BeginInvoke(openOrCloseSampleRunForm_Delegate,new object[2]{sampleRun,true});
 				}
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -1547,7 +1547,7 @@ namespace Practice
 			string fileString = selectFolderString+"\\sequence_structure.bin";
 			this.Text = mainForm.textBase +" - "+selectFolderString;
 			ongralText = this.Text;
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "載入中.....";
 			}
@@ -1567,7 +1567,7 @@ namespace Practice
 			if(curSequence.DeSerialize(myStream,bFormatter)==false)
 			{
 				myStream.Close();
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					MessageBox.Show("載入檔案錯誤，檔案無法完整開啟");
 				}
@@ -1591,7 +1591,7 @@ namespace Practice
 			progressbarControl_barEditItem.EditValue=100;
 			Update();
 			
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = " 準備 ";
 			}
@@ -1621,7 +1621,7 @@ namespace Practice
 			if(openFileDialog.ShowDialog()==DialogResult.OK)
 			{
 				SampleRun sampleRun = new SampleRun(this);
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					this.Status_barStaticItem.Caption = "載入中.....";
 				}
@@ -1641,7 +1641,7 @@ namespace Practice
 					BeginInvoke(openOrCloseSampleRunForm_Delegate,new object[2]{sampleRun,true});
 				}
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -1655,7 +1655,7 @@ namespace Practice
 		{
 			if(curSequence==null)
 			{
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					System.Windows.Forms.MessageBox.Show("無資料");
 				}
@@ -1667,7 +1667,7 @@ namespace Practice
 			}
 			if(curSequence!=null && curSequence.startToRun != null)
 			{
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					System.Windows.Forms.MessageBox.Show(" 正在接收偵檢器訊號,無法儲存 ");
 				}
@@ -1677,7 +1677,7 @@ namespace Practice
 				}
 				return;
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "儲存中.....";
 			}
@@ -1689,7 +1689,7 @@ namespace Practice
 			this.Update();
 			curSequence.Serialize();
 
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -1704,7 +1704,7 @@ namespace Practice
 
 			if(curSequence==null)
 			{
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					System.Windows.Forms.MessageBox.Show("無資料");
 				}
@@ -1717,7 +1717,7 @@ namespace Practice
 
 			if(curSequence!=null && curSequence.startToRun != null)
 			{
-				if((int)mainForm.language == 0)
+				if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 				{
 					System.Windows.Forms.MessageBox.Show(" 正在接收偵檢器訊號, 無法儲存 ");
 				}
@@ -1733,7 +1733,7 @@ namespace Practice
 			{
 				return;
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "儲存中.....";
 			}
@@ -1758,7 +1758,7 @@ namespace Practice
 			this.Text = mainForm.textBase +" - "+selectFolderString;
 			ongralText = this.Text;
 			this.progressbarControl_barEditItem.EditValue = 0;
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				this.Status_barStaticItem.Caption = "準備";
 			}
@@ -1783,7 +1783,7 @@ namespace Practice
 			}
 			gridControl_Sequence.DataSource = null;
 			gridControl_Sequence.RefreshDataSource();
-			Sample copyedSample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
+			Sample copiedSample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
 			Sample sampleNew= new Sample(curSequence.sampleList);
 			
 			
@@ -1813,7 +1813,7 @@ namespace Practice
 			
 
 
-			for(int i = 0; i < copyedSample.sampleRunList.Count; i++)
+			for(int i = 0; i < copiedSample.sampleRunList.Count; i++)
 			{
 				SampleRun sampleRun = new SampleRun(sampleNew.sampleRunList);
 
@@ -1876,11 +1876,11 @@ namespace Practice
 			{
 				return;
 			}
-			Sample copyedSample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
+			Sample copiedSample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
 			
-			for(int i = 0; i < copyedSample.sampleRunList.Count; i++)
+			for(int i = 0; i < copiedSample.sampleRunList.Count; i++)
 			{
-				SampleRun sampleRun = copyedSample.sampleRunList[i];
+				SampleRun sampleRun = copiedSample.sampleRunList[i];
 				if(sampleRun.sampleRunForm!=null)
 				{
 					sampleRun.sampleRunForm.Close();
@@ -1915,11 +1915,11 @@ namespace Practice
 					}
 				}
 			}
-			curSequence.sampleList.Insert(copyedSample.IndexInList,sampleNew);
+			curSequence.sampleList.Insert(copiedSample.IndexInList,sampleNew);
 			
 
 
-			for(int i = 0; i < copyedSample.sampleRunList.Count; i++)
+			for(int i = 0; i < copiedSample.sampleRunList.Count; i++)
 			{
 				SampleRun sampleRun = new SampleRun(sampleNew.sampleRunList);
 
@@ -1999,7 +1999,7 @@ namespace Practice
 
 
 			Sample sample = (Sample)curSampleRunList[bandedGridView_Sequence.FocusedRowHandle].Get_ParentObject("Sample");
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				if(System.Windows.Forms.MessageBox.Show(" 確定要移除樣品？(移除後無法回復)", " 移除確認 ", MessageBoxButtons.YesNo)== System.Windows.Forms.DialogResult.No)
 				{
@@ -2055,7 +2055,7 @@ namespace Practice
 			{
 				return;
 			}
-			if((int)mainForm.language == 0)
+			if(mainForm.language == MainForm.enum_Language.Chinese_Traditional)
 			{
 				if(System.Windows.Forms.MessageBox.Show(" 確定要移除樣品？(移除後無法回復)", " 移除確認 ", MessageBoxButtons.YesNo)== System.Windows.Forms.DialogResult.No)
 				{
