@@ -57,16 +57,16 @@ Public Class FormMain
         ''' <summary>
         ''' An id and name pair set only in the constructor, with read-only access.
         ''' </summary>
-        Private myCircutName As String
+        Private myCircuitName As String
         Private myCircuitId As Integer
         Public Sub New(ByVal pId As Integer, ByVal pName As String)
-            myCircutName = pName
+            myCircuitName = pName
             myCircuitId = pId
         End Sub
 
         Public ReadOnly Property CircuitName() As String
             Get
-                Return myCircutName
+                Return myCircuitName
             End Get
         End Property
 
@@ -79,7 +79,7 @@ Public Class FormMain
     End Class
 
     'フォームクロースイベント    
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub FormMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' With shutdownPasswd set, a cancelled dialog or a wrong password keeps the form open. The
         ' yes/no confirmation follows only after that.
@@ -133,7 +133,7 @@ Public Class FormMain
     End Sub
 
     'フォームオープンイベント
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim OKFlg As Boolean = True
 
@@ -176,7 +176,7 @@ Public Class FormMain
 
         ' These texts are the literal values the queries check for "all classes" and "today". They
         ' must match the strings used in every filter.
-        ComboBoxBestLapChartRange.Text = CStr(10)
+        ComboBoxBestLapChartRange.Text = "10"
         ComboBoxBestLapDateSelect.Text = "< Today >"
         ComboBoxBestLapClassSelect.Text = "< ALL >"
         ComboBoxMainClassSelect.Text = "< ALL >"
@@ -441,8 +441,8 @@ Public Class FormMain
     Private Sub WriteData(ByVal pData As String)
         Try
 
-            Dim d As New SetTextCallback(AddressOf SetDeoderTxt)
-            ' DataReceived runs on a serial-port worker thread. BeginInvoke runs SetDeoderTxt on
+            Dim d As New SetTextCallback(AddressOf SetDecoderTxt)
+            ' DataReceived runs on a serial-port worker thread. BeginInvoke runs SetDecoderTxt on
             ' the UI thread and EndInvoke waits for it, so the next line is not read until this one
             ' has been stored and shown. Mono's InvokeRequired (which its Invoke also asks) answers
             ' False while Load still runs, and for a control whose handle is not made yet.
@@ -454,7 +454,7 @@ Public Class FormMain
     End Sub
 
 
-    Private Sub SetDeoderTxt(ByVal pData As String)
+    Private Sub SetDecoderTxt(ByVal pData As String)
         Try
 
             ' Spaces are turned into tabs so that either separator splits the same way. Two spaces
@@ -1440,7 +1440,7 @@ Public Class FormMain
 
     Private Sub TimerTimeOut_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerTimeOut.Tick
         Try
-            ' The decoder's replies to command 10 are handled in SetDeoderTxt.
+            ' The decoder's replies to command 10 are handled in SetDecoderTxt.
             SerialWrite("?;" & DecoderID & ";0;10;")
         Catch ex As Exception
             TextBoxLogWrite("-> TimerTimeOut_Tick Exception")
@@ -1770,7 +1770,7 @@ Public Class FormMain
             ComboBoxBestLapClassSelect.Items.Add("< ALL >")
             For i = 0 To dataTableBL0.Rows.Count - 1
                 ' DBNull.ToString gives "", so sessions of drivers with no class are left out.
-                If CStr(dataTableBL0.Rows(i)("class").ToString) <> "" Then
+                If dataTableBL0.Rows(i)("class").ToString <> "" Then
                     ComboBoxBestLapClassSelect.Items.Add(dataTableBL0.Rows(i)("class"))
                 End If
             Next

@@ -171,7 +171,7 @@ Module SQLiteModule
         ''' Queued session ids, stored as strings: the Integer is converted when added in SetMailQ
         ''' and converted back with CInt when sent.
         ''' </summary>
-        Private MaiList As New List(Of String)
+        Private MailList As New List(Of String)
         Private SendTimer As New Timer()
         Private BWSendMail As New System.ComponentModel.BackgroundWorker()
 
@@ -726,16 +726,16 @@ Module SQLiteModule
 
 
                 Dim tEmpty As Boolean = False
-                Dim tQcount As Integer = MaiList.Count
+                Dim tQcount As Integer = MailList.Count
                 Dim loopCounter As Integer
                 For loopCounter = 0 To tQcount - 1
                     ' The head of the queue is removed whether or not SendMail succeeds, so a
                     ' report that fails to send is not tried again.
                     Try
-                        Me.SendMail(CInt(MaiList(0)))
+                        Me.SendMail(CInt(MailList(0)))
                     Finally
-                        SyncLock MaiList
-                            MaiList.RemoveAt(0)
+                        SyncLock MailList
+                            MailList.RemoveAt(0)
                         End SyncLock
                     End Try
                 Next
@@ -753,7 +753,7 @@ Module SQLiteModule
 
         End Function
 
-        Private Function SendMail(pSesionID As Integer) As Boolean
+        Private Function SendMail(pSessionID As Integer) As Boolean
 
             ' No database access or upload is attempted while the server cannot be reached. In
             ' that case the report is simply not sent.
@@ -763,11 +763,11 @@ Module SQLiteModule
             Dim tUrl As String = ServerName & "/practice/lap_mail.php"
             Dim tEncoding = System.Text.Encoding.GetEncoding("utf-8")
             Dim tFrom As String = My.Settings.mailAddress
-            Dim tTo As String = GetMailTo(pSesionID)
+            Dim tTo As String = GetMailTo(pSessionID)
             Dim tKey As String = "YOUR_MAIL_KEY"
             Dim tMailSubject As String = "Lap Time Mail Service - " & My.Settings.trackName & " -"
-            Dim tMailTextHeader As String = GetLapHeader(pSesionID)
-            Dim tMailTextBody As String = GetLapBody(pSesionID)
+            Dim tMailTextHeader As String = GetLapHeader(pSessionID)
+            Dim tMailTextBody As String = GetLapBody(pSessionID)
             Dim tCult As String = System.Globalization.CultureInfo.CurrentCulture.Name()
 
             ' The mail connection is closed before the upload, so the database is not held open
@@ -838,8 +838,8 @@ Module SQLiteModule
         Private Sub SetMailQ(ByVal pSessionID As Integer)
 
             If My.Settings.lapMail Then
-                SyncLock MaiList
-                    MaiList.Add(pSessionID)
+                SyncLock MailList
+                    MailList.Add(pSessionID)
                 End SyncLock
             End If
         End Sub
@@ -1258,7 +1258,7 @@ Module SQLiteModule
         ''' </summary>
         Public Function [Import](ByVal pFileName As String)
             Dim tTPInfo As New SQLiteModule.TPInfo
-            Dim tRetrun As Boolean = True
+            Dim tReturn As Boolean = True
             ' CSVファイルを開く (#1)
             Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(pFileName, System.Text.Encoding.GetEncoding("UTF-8"))
                 Dim fields() As String
@@ -1290,11 +1290,11 @@ Module SQLiteModule
 
                     Loop
                 Catch ex As Exception
-                    tRetrun = False
+                    tReturn = False
                 End Try
             End Using
 
-            Return tRetrun
+            Return tReturn
         End Function
 
         Private _noRecord As Boolean
