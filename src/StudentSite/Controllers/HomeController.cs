@@ -17,8 +17,7 @@ namespace practice.Controllers
         [Authorize]
         public ActionResult studentsList()
         {
-            var studentsList = db.StdRecords.ToList();
-            return View(studentsList);
+            return View(db.StdRecords.ToList());
         }
 
         public ActionResult Index()
@@ -77,14 +76,10 @@ namespace practice.Controllers
         {
             var std = db.StdRecords.Find(id);
             if (std == null) return HttpNotFound();
-            var name = Request["name"];
-            std.Name = name;
-            var fname = Request["father"];
-            std.FName = fname;
-            var phone = Request["phone"];
-            std.Phone = phone;
-            var email = Request["email"];
-            std.Email = email;
+            std.Name = Request["name"];
+            std.FName = Request["father"];
+            std.Phone = Request["phone"];
+            std.Email = Request["email"];
             db.SaveChanges();
             return RedirectToAction("studentsList");
         }
