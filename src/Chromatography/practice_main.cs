@@ -208,6 +208,10 @@ namespace Practice
             runDateTime = DateTime.Now;
             latestUserInterActiveDateTime = DateTime.Now;
             curSample = (Sample)Get_ParentObject("Sample");
+            if (curSample != null)
+            {
+                runTime = curSample.RunTime;
+            }
             usedDetectorList = new Used_DeviceList(this);
             Used_Device anUsedDetector = null;
             SequenceForm theSequenceForm = (SequenceForm)(this.Get_ParentObject("SequenceForm"));

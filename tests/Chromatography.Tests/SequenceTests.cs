@@ -80,6 +80,12 @@ public class SequenceTests
             Assert.DoesNotContain("New_R1.sru", Files(ui.Folder));
             Ui.Click(form, "Delete_Sample");
             Assert.Equal(3, Names(form).Length);
+            form.bandedGridView_Sequence.FocusedRowHandle = 0;
+            Ui.Click(form, "Add_SampleRun");
+            Assert.All(Enumerable.Range(0, 4), i => Assert.Equal(5f, form.curSampleRunList[i].RunTime));
+            form.Dispose();
+            SequenceForm opened = ui.OpenSequence(main, SequenceForm.enum_OpenOrNew.Open);
+            Assert.All(Enumerable.Range(0, 4), i => Assert.Equal(5f, opened.curSampleRunList[i].RunTime));
         });
     }
 
